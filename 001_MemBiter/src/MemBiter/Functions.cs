@@ -1,0 +1,189 @@
+namespace MemBiter
+{
+    public class Functions
+    {
+        /// <summary>
+        /// Fixed table of 50 four-byte slots (200 bytes), one per pointer ID; slot 0 value means
+        /// free.
+        /// </summary>
+        public static unsafe int* usedAddresses = (int*) MemBiter.Module1.jg(200U);
+
+        public static unsafe sbyte* arrayX;
+
+        public static int VehiclePoolOffset = 22812592;
+
+        public static uint getBase()
+        {
+            return MemBiter.Module1.jh();
+        }
+        /// <summary>
+        /// Returns the slot address, not its contents: ID 3 gives base + 12. No bounds check
+        /// against the 50 slots.
+        /// </summary>
+        public unsafe static int getPointerFromList(int ID)
+        {
+            return (ID * 4) + (int)usedAddresses;
+        }
+
+        public unsafe static int[] getAllPointersFromList()
+        {
+            int counter;
+            int[] pointers = new int[50];
+            // Fifty slot addresses, each 4 bytes past the previous one.
+            for (counter = 0; counter < 50; counter++)
+            {
+                pointers[counter] = (counter*4)+(int)usedAddresses;
+            }
+            return pointers;
+        }
+
+        public unsafe static int getAddressOfList()
+        {
+            return (int)usedAddresses;
+        }
+
+        /// <summary>
+        /// Reads the stored pointer in slot ID; zero means nothing is held there.
+        /// </summary>
+        public unsafe static int checkNull(int ID)
+        {
+            return *(int*)((int)(ID * 4) + (int)usedAddresses);
+        }
+
+        public unsafe static sbyte releaseRRRPointer(int ID)
+        {
+            // Returns 1 only when a held pointer was freed; the slot is zeroed so a second call
+            // returns 0 instead of freeing twice.
+            if (usedAddresses == null)
+                return 0;
+
+            if (*(int*)((int)usedAddresses + (ID * 4)) != 0)
+            {
+                MemBiter.Module1.ji(*(int*)((int)usedAddresses + (ID * 4)));
+                *(int*)((int)usedAddresses + (ID * 4)) = 0;
+                return 1;
+            }
+            return 0;
+        }
+
+        public unsafe static int getPtrEmptyRecordingInByte(int sizeArr)
+        {
+            // Only one recording buffer exists at a time; any earlier one is freed, so pointers
+            // returned by earlier calls become invalid.
+            if (arrayX != null)
+                MemBiter.Module1.ji((void*)arrayX);
+            arrayX = (sbyte*)MemBiter.Module1.jg((uint)sizeArr);
+            int counter;
+            int sizeByte = 1;
+            int counter2 = 0;
+            // Buffer is zero-filled except that every 32nd byte after the first is 1: indices 32,
+            // 64, 96 get 1 while index 0 stays 0, because counter2 starts at 0.
+            for (counter = 0; counter < sizeArr; counter++)
+            {
+                *(sbyte*)((int)arrayX + counter * sizeByte) = 0;
+                if (counter2 == 32)
+                {
+                    *(sbyte*)((int)arrayX + counter * sizeByte) = 1;
+                    counter2 = 0;
+                }
+                counter2 = counter2 + 1;
+            }
+            return (int)arrayX;
+        }
+
+        public unsafe static int getBase2()
+        {
+            return MemBiter.Module1.GetModuleHandleW(0);
+        }
+
+        public unsafe static void setPTFXTint(int ptfx, int r, int g, int b, int a)
+        {
+            MemBiter.Module1.iw(3489415208U, ptfx, r, g, b, a);
+        }
+
+
+        /// <summary>
+        /// PoolAddress is an offset added to the module base, not an absolute address.
+        /// </summary>
+        public static int[] GetListOfHandlesInPool(int PoolAddress)
+        {
+            return MemBiter.Module1.gb((int)MemBiter.Module1.jh() + PoolAddress);
+        }
+
+        public static int[] GetBlipHandleList(int PoolAddress)
+        {
+            return MemBiter.Module1.gj((int)MemBiter.Module1.jh() + PoolAddress);
+        }
+
+        /// <summary>
+        /// The unsigned offset is added to the base before the cast, so the sum wraps as uint
+        /// rather than int.
+        /// </summary>
+        public static int[] GetWeaponHandleList(uint PoolAddress)
+        {
+            return MemBiter.Module1.gk((int)(MemBiter.Module1.jh() + PoolAddress));
+        }
+
+        public static int getBaseAddress()
+        {
+            return (int)MemBiter.Module1.jh();
+        }
+
+
+        /// <summary>
+        /// Each wrapper passes a fixed hash identifying the game function; the Module1 call chosen
+        /// matches the argument shape.
+        /// </summary>
+        public unsafe static void attachPedToVehicle(int Ped, int Vehicle, int bone, int flagA, float x, float y, float z, float extra, int extra1, int extra2)
+        {
+            MemBiter.Module1.iz(1595939267U, Ped, Vehicle, bone, flagA, x, y, z, extra, extra1, extra2);
+        }
+
+        public unsafe static void SetRecToPointNearCoord(int vehicle, float x, float y, float z)
+        {
+            MemBiter.Module1.jc(2071143520U, vehicle, x, y, z);
+        }
+
+        public unsafe static void SetFOVChannelScript(int bl)
+        {
+            MemBiter.Module1.jd(1431955472U, bl);
+        }
+
+        public unsafe static void SetCarFOVMax(float fmax)
+        {
+            MemBiter.Module1.je(1772434737U, fmax);
+        }
+
+        public unsafe static void SetCarFOVMin(float fmin)
+        {
+            MemBiter.Module1.je(678903955U, fmin);
+        }
+
+        public unsafe static void SetCarFOVStartSpeed(float fStartSpeed)
+        {
+            MemBiter.Module1.je(118142940U, fStartSpeed);
+        }
+
+        public unsafe static void SetCarFOVRate(float fRate)
+        {
+            MemBiter.Module1.je(1397740750U, fRate);
+        }
+
+        public unsafe static void ApplyForceToObject(int objHandle, int param1, float x, float y, float z, float rx, float ry, float rz, int param2, int param3, int param4, int param5)
+        {
+            MemBiter.Module1.ja(3036455417U, objHandle, param1, x, y, z, rx, ry, rz, param2, param3, param4, param5);
+        }
+
+        public unsafe static void setVisibility(float x, float y, float z, float radius, int model, int state)
+        {
+            MemBiter.Module1.ix(1882173163U, x, y, z, radius, model, state);
+        }
+        /// <summary>
+        /// Same argument shape as setVisibility; only the function hash differs.
+        /// </summary>
+        public unsafe static void setCollision(float x, float y, float z, float radius, int model, int state)
+        {
+            MemBiter.Module1.ix(2281975239U, x, y, z, radius, model, state);
+        }
+    }
+}
