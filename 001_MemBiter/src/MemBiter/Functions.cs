@@ -185,5 +185,195 @@ namespace MemBiter
         {
             MemBiter.Module1.ix(2281975239U, x, y, z, radius, model, state);
         }
+
+        public unsafe static int GetInt(int offset, int address)
+        {
+            return *(int*)(address + offset);
+        }
+
+        public static int GetInt(int offset, uint address)
+        {
+            return GetInt(offset, (int)address);
+        }
+
+        public unsafe static void SetInt(int offset, int address, int value)
+        {
+            *(int*)(address + offset) = value;
+        }
+
+        public static void SetInt(int offset, uint address, int value)
+        {
+            SetInt(offset, (int)address, value);
+        }
+
+        public unsafe static float GetFloat(int offset, int address)
+        {
+            return *(float*)(address + offset);
+        }
+
+        public static float GetFloat(int offset, uint address)
+        {
+            return GetFloat(offset, (int)address);
+        }
+
+        public unsafe static void SetFloat(int offset, int address, float value)
+        {
+            *(float*)(address + offset) = value;
+        }
+
+        public static void SetFloat(int offset, uint address, float value)
+        {
+            SetFloat(offset, (int)address, value);
+        }
+
+        public unsafe static byte GetByte(int offset, int address)
+        {
+            return *(byte*)(address + offset);
+        }
+
+        public static byte GetByte(int offset, uint address)
+        {
+            return GetByte(offset, (int)address);
+        }
+
+        public unsafe static void SetByte(int offset, int address, byte value)
+        {
+            *(byte*)(address + offset) = value;
+        }
+
+        public static void SetByte(int offset, uint address, byte value)
+        {
+            SetByte(offset, (int)address, value);
+        }
+
+        public unsafe static sbyte GetSChar(int offset, int address)
+        {
+            return *(sbyte*)(address + offset);
+        }
+
+        public static sbyte GetSChar(int offset, uint address)
+        {
+            return GetSChar(offset, (int)address);
+        }
+
+        public unsafe static void SetSChar(int offset, int address, sbyte value)
+        {
+            *(sbyte*)(address + offset) = value;
+        }
+
+        public static void SetSChar(int offset, uint address, sbyte value)
+        {
+            SetSChar(offset, (int)address, value);
+        }
+
+        public unsafe static ushort GetUInt16(int offset, int address)
+        {
+            return *(ushort*)(address + offset);
+        }
+
+        public static ushort GetUInt16(int offset, uint address)
+        {
+            return GetUInt16(offset, (int)address);
+        }
+
+        public unsafe static void SetUInt16(int offset, int address, ushort value)
+        {
+            *(ushort*)(address + offset) = value;
+        }
+
+        public static void SetUInt16(int offset, uint address, ushort value)
+        {
+            SetUInt16(offset, (int)address, value);
+        }
+
+        public unsafe static uint GetUnsignedInt(int offset, int address)
+        {
+            return *(uint*)(address + offset);
+        }
+
+        public static uint GetUnsignedInt(int offset, uint address)
+        {
+            return GetUnsignedInt(offset, (int)address);
+        }
+
+        public unsafe static void SetUnsignedInt(int offset, int address, uint value)
+        {
+            *(uint*)(address + offset) = value;
+        }
+
+        public static void SetUnsignedInt(int offset, uint address, uint value)
+        {
+            SetUnsignedInt(offset, (int)address, value);
+        }
+
+        public unsafe static void SetBytes(int offset, int address, sbyte[] bytes, int count)
+        {
+            for (int counter = 0; counter < count; counter++)
+                *(sbyte*)(address + offset + counter) = bytes[counter];
+        }
+
+        /// <summary>
+        /// PoolOffset is added to the module base; the pool struct starts with the objects
+        /// pointer and holds the entry size at +12. The handle's index sits above its low byte.
+        /// </summary>
+        public unsafe static int GetAddressOfItemInPool(int PoolOffset, int handle)
+        {
+            int pool = *(int*)((int)MemBiter.Module1.jh() + PoolOffset);
+            return *(int*)pool + (handle >> 8) * *(int*)(pool + 12);
+        }
+
+        /// <summary>
+        /// Address of entry index of the handling array (0x110 bytes each).
+        /// </summary>
+        public static int getAddressOfArray(int index)
+        {
+            return (int)MemBiter.Module1.jh() + 0x1200000 + index * 0x110;
+        }
+
+        /// <summary>
+        /// Copies the frames into a new block, 32 bytes each in field order, and returns its
+        /// address. The block is not kept in the pointer table.
+        /// </summary>
+        public unsafe static int getAddressofRecording(VehicleRecordingEx[] recording)
+        {
+            VehicleRecordingEx* frames = (VehicleRecordingEx*)MemBiter.Module1.jg((uint)(recording.Length * 32));
+            for (int counter = 0; counter < recording.Length; counter++)
+                frames[counter] = recording[counter];
+            return (int)frames;
+        }
+
+        /// <summary>
+        /// Empty (zeroed) buffer of count 32-byte frames, kept in pointer table slot ID; whatever
+        /// the slot held before is freed.
+        /// </summary>
+        public unsafe static int getPtrEmptyRecording(int ID, int count)
+        {
+            releaseRRRPointer(ID);
+            *(int*)((int)usedAddresses + (ID * 4)) = (int)MemBiter.Module1.jg((uint)(count * 32));
+            return checkNull(ID);
+        }
+
+        /// <summary>
+        /// The model info array at base + arrayOffset holds one pointer per model index.
+        /// </summary>
+        public unsafe static int getModelInfoInt(int modelIndex, int arrayOffset, int offset)
+        {
+            return GetInt(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4));
+        }
+
+        public unsafe static float getModelInfoFloat(int modelIndex, int arrayOffset, int offset)
+        {
+            return GetFloat(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4));
+        }
+
+        public unsafe static void setModelInfoInt(int modelIndex, int arrayOffset, int offset, int value)
+        {
+            SetInt(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+        }
+
+        public unsafe static void setModelInfoFloat(int modelIndex, int arrayOffset, int offset, float value)
+        {
+            SetFloat(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+        }
     }
 }
