@@ -236,9 +236,9 @@ namespace MemBiter
             return GetByte(offset, (int)address);
         }
 
-        public unsafe static void SetByte(int offset, int address, byte value)
+        public unsafe static void SetByte(int offset, int address, int value)
         {
-            *(byte*)(address + offset) = value;
+            *(byte*)(address + offset) = (byte)value;
         }
 
         public static void SetByte(int offset, uint address, byte value)
