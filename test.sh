@@ -4,6 +4,7 @@ set -e
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
 dotnet build IVMBReplay.slnx -nologo -v q
+sh install.sh
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 status=0
 for dll in 001_MemBiter/tests/bin/Debug/net48/MemBiter.Tests.dll \

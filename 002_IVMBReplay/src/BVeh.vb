@@ -858,7 +858,7 @@ Public Class BVeh
                 TARGET_BREAK(ID) = 0
 
             End If
-            If (SPEED_DELAY > GTA.getTimerA() Or GTA.Game.isGameKeyPressed(GTA.GameKey.MoveDown)) Then
+            If (SPEED_DELAY > getTimerA() Or GTA.Game.isGameKeyPressed(GTA.GameKey.MoveDown)) Then
 
             End If
             Dim bw As Integer = 0
@@ -1349,6 +1349,22 @@ Public Class BVeh
                 RESULTS.Winning = CType(ID, DriverID)
             End If
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Once a second per driver: when the target has not moved relative to the car since the last
+    ''' check, the driver is taken as stuck and autoDrive moves it on.
+    ''' </summary>
+    Private Sub smartDrive(ByVal ID As Integer)
+        If (DRIVERS.Count <= ID OrElse FROZEN OrElse SMART_TIME(ID) > getTimerA()) Then
+            Return
+        End If
+        SMART_TIME(ID) = getTimerA() + 1000
+        Dim offset As Vector3 = DRIVERS(ID).GetOffset(TARGETPOS(ID))
+        If (offset.DistanceTo(SMART_LAST_OFFSET(ID)) < 0.5F) Then
+            autoDrive(ID)
+        End If
+        SMART_LAST_OFFSET(ID) = offset
     End Sub
 
     Public Sub drivePath(ByVal id As Integer)

@@ -19,7 +19,7 @@ Module BestTimes
 					If Game.LocalPlayer.Character.isSittingInVehicle() Then
 						Dim DriveForce As Single
 						' Similar cars are matched by the handling drive force, passed on as text.
-						DriveForce = getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CVehicleInfo.m_fDriveForce)
+						DriveForce = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fDriveForce)
 						importScores(2, CStr(DriveForce))
 						gotoMenu(MENU_GROUP_NAMES.Scores, False)
 					End If

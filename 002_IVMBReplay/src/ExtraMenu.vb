@@ -487,13 +487,13 @@ Module ExtraMenu
             GTAMenu.ismouseDOwn = False
         End If
 
-        If GTAMenu.getMouseWheel() < 0 And GTAMenu.isWheel = False Then
+        If getMouseWheel() < 0 And GTAMenu.isWheel = False Then
 
             menuItemDown()
             GTAMenu.MENU_SLOT_INJECTING = True
             DrawHUD.showInfo("Item " & CStr(GTAMenu.GTA_MENU_ITEM + MENU_OFFSET), False, 5000)
 
-        ElseIf GTAMenu.getMouseWheel() > 0 And GTAMenu.isWheel = False Then
+        ElseIf getMouseWheel() > 0 And GTAMenu.isWheel = False Then
 
             menuItemUp()
             GTAMenu.MENU_SLOT_INJECTING = True

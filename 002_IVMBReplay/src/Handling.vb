@@ -2,6 +2,9 @@ Imports GTA, GTA.Math, System.Drawing, System.Windows.Forms
 
 Module Handling
 
+    ' The live values of the edited vehicle's handling, as the menu rows show them.
+    Dim power, breaks, inertia, collision, deformation, suspension, accel As Single
+
 
     ''' <summary>
     ''' Runs each pass only while the player sits in a vehicle. The six values are read back from

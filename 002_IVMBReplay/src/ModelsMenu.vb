@@ -2,6 +2,8 @@ Imports GTA, GTA.Math, System.Drawing, System.Windows.Forms
 
 Module ModelsMenu
 
+    Public MODELS_LIST As New List(Of String)
+
     ''' <summary>
     ''' Only the wheel is handled here, not clicks. MENU_SLOT_INJECTING is set on any wheel step,
     ''' even one stopped at either end.

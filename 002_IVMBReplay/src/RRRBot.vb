@@ -150,7 +150,7 @@ Module RRRBot
     Sub setBytes()
         ' Five bytes of 1 are written at the address stored at offset 20 from getBase2() +
         ' PoolPtr.
-        Dim val1 = GetInt(20, getBase2() + PoolPtr)
+        Dim val1 = GetInt(20, getBase2() + CarrecInOut.PoolPtr)
         MemBiter.Functions.SetBytes(0, val1, New SByte() {1, 1, 1, 1, 1}, 5)
     End Sub
 
@@ -159,7 +159,7 @@ Module RRRBot
         If AI_DISABLE_HIT_CHECK = True Then Exit Sub
 
         Dim x As Integer = 0
-        For Each val In REC_CAR2
+        For Each val As GTA.Vehicle In REC_CAR2
             If GTA.Game.Exists(val) Then
                 If GTA.Game.LocalPlayer.Character.isSittingInVehicle Then
                     ' The player's car must be closer than one second of the bot's travel, in
@@ -261,7 +261,7 @@ NextBot:
         Dim x As Integer = 0
         ' No bot is checked while a new bot is being loaded.
         If is_loading_new_bot Then Exit Sub
-        For Each val In REC_CAR2
+        For Each val As GTA.Vehicle In REC_CAR2
             If GTA.Game.Exists(val) Then
                 Dim botID = BOT_RRR_ID(x)
                 Dim vehAddr As GTA.base.iAddressableObject = val
@@ -545,7 +545,7 @@ NextBot:
         ' Recording slots are numbered from 1. This matches getBotRecord, which never returns
         ' index 0.
         Dim x As Integer = 1
-        For Each val In NEW_RRR_LIST
+        For Each val As ExtendedRRR In NEW_RRR_LIST
             clearRecMem(True, x)
             val.clear()
             val.CREATED_BOTS = 0
@@ -565,7 +565,7 @@ NextBot:
         ' Recording needs the player in a vehicle. If there are no bots yet, one slot is created
         ' for the recording.
         If GTA.Game.LocalPlayer.Character.isSittingInVehicle = False Then showInfo("Please enter vehicle to start recording.", False, 5000) : Exit Sub
-        record.Clear()
+        CarrecInOut.record.Clear()
         If BOTS.Count = 0 Then
             setNumberOfBots(New GTA.ParameterCollection(1))
         End If

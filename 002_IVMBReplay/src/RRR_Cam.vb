@@ -182,4 +182,30 @@ Module RRR_Cam
 
     End Sub
 
+    ''' <summary>
+    ''' Runs each tick. While the free camera is active and not pointed at anything, the player
+    ''' gives up control; W/S move the camera along its direction, A/D sideways, E/C up and down
+    ''' (Left Shift five times faster), and the mouse turns it unless R is held for editing.
+    ''' </summary>
+    Public Sub watchCamMovement()
+        If Not Game.Exists(WEB_CAM) OrElse Not WEB_CAM.isActive OrElse IS_POINTED Then Exit Sub
+        Game.LocalPlayer.CanControlCharacter = False
+        Dim stp As Single = 1.0F
+        If Game.isKeyPressed(Keys.LShiftKey) Then stp = 5.0F
+        Dim side As Vector3 = Helper.HeadingToDirection(WEB_CAM.Heading - 90)
+        If Game.isKeyPressed(Keys.W) Then WEB_CAM.Position += WEB_CAM.Direction * stp
+        If Game.isKeyPressed(Keys.S) Then WEB_CAM.Position -= WEB_CAM.Direction * stp
+        If Game.isKeyPressed(Keys.D) Then WEB_CAM.Position += side * stp
+        If Game.isKeyPressed(Keys.A) Then WEB_CAM.Position -= side * stp
+        If Game.isKeyPressed(Keys.E) Then WEB_CAM.Position += New Vector3(0, 0, stp)
+        If Game.isKeyPressed(Keys.C) Then WEB_CAM.Position -= New Vector3(0, 0, stp)
+
+        Dim p As PointF = Game.Mouse.Movement
+        If (p.X <> 0 Or p.Y <> 0) And Not Game.isKeyPressed(Keys.R) Then
+            ' Right turns toward a lower heading; the pitch stays within about 80 degrees.
+            Dim pitch As Double = System.Math.Asin(System.Math.Max(-0.98, System.Math.Min(0.98, WEB_CAM.Direction.Z))) - p.Y * 0.005
+            WEB_CAM.Direction = Helper.HeadingToDirection(WEB_CAM.Heading - p.X * 0.5F) * CSng(System.Math.Cos(pitch)) + New Vector3(0, 0, CSng(System.Math.Sin(pitch)))
+        End If
+    End Sub
+
 End Module

@@ -409,7 +409,7 @@ Module RRR_Checkpoints
                         RRR_Common.LAP_START_TIME(0) = Common.getTimerA()
                         ' Any state other than NONE blocks a second count until the player leaves
                         ' the sideways band.
-                        RRR_Common.LAP_START_STATE(0) = RRRBot.START_STATE.BOT_IDS
+                        RRR_Common.LAP_START_STATE(0) = RRRBot.START_STATE.INITIALIZED
                     End If
                 End If
             Else

@@ -11,40 +11,40 @@ Module RRR_Common
 
 
     ''' <summary>
-    ''' Nothing here sets defaults: flags start False, numbers at 0, and strings and objects as
-    ''' Nothing until assigned.
+    ''' Nothing here sets defaults: flags start False, numbers at 0, and strings and objects
+    ''' other than the collections as Nothing until assigned.
     ''' </summary>
     Public IS_GAME_HACKED_CAM As Boolean
     Public CURRENT_BOT As Integer ' Current bot for bot thoughts!
     Public ENABLE_COLLISION As Boolean
     Public RACE_TYPE As RRRBot.replayRaceType
     ''' <summary>
-    ''' Each collection is Nothing until it is created elsewhere; calling Add or Item before that
-    ''' throws NullReferenceException. Collection(Of T) indexes from 0 and keeps duplicates.
+    ''' Each collection is created empty here. Collection(Of T) indexes from 0 and keeps
+    ''' duplicates.
     ''' </summary>
-    Public RRR_DANGEROUS_CURVES As Collections.ObjectModel.Collection(Of Vector3)
-    Public RRR_ULTRA_DANGEROUS_CURVES As Collections.ObjectModel.Collection(Of Vector3)
-    Public LAP_START_TIME As Collections.ObjectModel.Collection(Of Single)
-    Public LAP_START_STATE As Collections.ObjectModel.Collection(Of RRRBot.START_STATE)
-    Public CAM_OFFSETS As Collections.ObjectModel.Collection(Of Vector3)
-    Public CAM_OFFSETS_2 As Collections.ObjectModel.Collection(Of Vector3)
+    Public RRR_DANGEROUS_CURVES As New Collections.ObjectModel.Collection(Of Vector3)
+    Public RRR_ULTRA_DANGEROUS_CURVES As New Collections.ObjectModel.Collection(Of Vector3)
+    Public LAP_START_TIME As New Collections.ObjectModel.Collection(Of Single)
+    Public LAP_START_STATE As New Collections.ObjectModel.Collection(Of RRRBot.START_STATE)
+    Public CAM_OFFSETS As New Collections.ObjectModel.Collection(Of Vector3)
+    Public CAM_OFFSETS_2 As New Collections.ObjectModel.Collection(Of Vector3)
     Public FIRST_POLE_POSITION As Vector3
     Public FIRST_POLE_HEADING As Single
-    Public BOT_RRR_ID As Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_RRR_ID As New Collections.ObjectModel.Collection(Of Integer)
     Public LOADED_REC As Collections.ObjectModel.Collection(Of Integer) ' ID of recording.
-    Public BOT_NAMES As Collections.ObjectModel.Collection(Of String)
-    Public BOT_MODELS As Collections.ObjectModel.Collection(Of Integer)
-    Public BOT_STATE As Collections.ObjectModel.Collection(Of Single)
-    Public BOT_TIMER As Collections.ObjectModel.Collection(Of Integer)
-    Public BOT_CURRENT_PT As Collections.ObjectModel.Collection(Of Single)
-    Public BOT_SHOULD_RLD As Collections.ObjectModel.Collection(Of Boolean)
-    Public SHOULD_SKIP As Collections.ObjectModel.Collection(Of Boolean)
-    Public BOT_MAX_SPEED As Collections.ObjectModel.Collection(Of Single)
-    Public CAM_PATH_POSITIONS As Collections.ObjectModel.Collection(Of Integer)
-    Public SCORE_LIST As Collections.ObjectModel.Collection(Of Integer)
-    Public BOT_CHECKPOINT_PT As Collections.ObjectModel.Collection(Of Integer)
-    Public BOT_CURRENT_DNGR_ZONE As Collections.ObjectModel.Collection(Of Integer)
-    Public BOT_CURRENT_THOUGHTS As Collections.ObjectModel.Collection(Of RRRBot.BotMind)
+    Public BOT_NAMES As New Collections.ObjectModel.Collection(Of String)
+    Public BOT_MODELS As New Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_STATE As New Collections.ObjectModel.Collection(Of Single)
+    Public BOT_TIMER As New Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_CURRENT_PT As New Collections.ObjectModel.Collection(Of Single)
+    Public BOT_SHOULD_RLD As New Collections.ObjectModel.Collection(Of Boolean)
+    Public SHOULD_SKIP As New Collections.ObjectModel.Collection(Of Boolean)
+    Public BOT_MAX_SPEED As New Collections.ObjectModel.Collection(Of Single)
+    Public CAM_PATH_POSITIONS As New Collections.ObjectModel.Collection(Of Integer)
+    Public SCORE_LIST As New Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_CHECKPOINT_PT As New Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_CURRENT_DNGR_ZONE As New Collections.ObjectModel.Collection(Of Integer)
+    Public BOT_CURRENT_THOUGHTS As New Collections.ObjectModel.Collection(Of RRRBot.BotMind)
     Public SHOW_BLIPS As Boolean
     Public HINT_SOUND As String
     Public HINT_DELAY As Integer
@@ -56,7 +56,7 @@ Module RRR_Common
     Public CHECKPOINT_PT As Vector3
     Public RRR_SLOT As Integer
     Public reloadCount As Integer
-    Public reloadList As Collections.ObjectModel.Collection(Of Integer)
+    Public reloadList As New Collections.ObjectModel.Collection(Of Integer)
     Public SKIP_ID As Integer
     Public WATCH_COLLISION As Boolean
     Public ADVANCED_AI As Boolean
@@ -77,13 +77,13 @@ Module RRR_Common
     Public AI_DISABLE_HIT_CHECK As Boolean
     Public AI_DISABLE_DANGEROUS_CURVES As Boolean
     Public PLAYERS_POS As Integer
-    Public PATH_FILE As Collections.ObjectModel.Collection(Of String)
+    Public PATH_FILE As New Collections.ObjectModel.Collection(Of String)
     Public TEST_ITEM As Integer
     Public DANGEROUS_CURVE_ANGLE As Single
     Public DANGEROUS_CURVE_LOOKUP_DST As Integer
     Public FILE_EDITED_NAME As String
     Public FILE_EDITING_ON As Boolean
-    Public loadedRecAddresses As Collections.ObjectModel.Collection(Of Integer)
+    Public loadedRecAddresses As New Collections.ObjectModel.Collection(Of Integer)
     Public DELAYED_RELEASE_RRR As Boolean
     Public IS_POINTED As Boolean
     Public WEB_CAM As Camera

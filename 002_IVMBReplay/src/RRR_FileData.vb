@@ -19,10 +19,10 @@ Module RRR_FileData
         End Sub
     End Class
 
-    Public RecordRegistry As ObjectModel.Collection(Of ExtendedRecord)
+    Public RecordRegistry As New ObjectModel.Collection(Of ExtendedRecord)
     Public TXT_DISCLAIMER As String
 
-    Public TXT_DISPLAIMER_LINES As Collection(Of String)
+    Public TXT_DISPLAIMER_LINES As New Collection(Of String)
     Public CURRENT_CAM_ID As Integer
     Public WORLD_CAM_OFF As Vector3
     Public PREV_CAM_ID As Integer
@@ -283,10 +283,11 @@ Module RRR_FileData
     Public Function GetFiles(path As String, searchPattern As String) As String()
         ' Patterns are separated by "|". Distinct removes files matched by more than one pattern,
         ' and the result is sorted by full path.
+        ' Paths come back with backslashes only, since scanFolderOnce cuts names at the last one.
         Dim Expressions = searchPattern.Split("|"c)
         Dim Files As New List(Of String)
         For Each Expression In Expressions
-            Files.AddRange(Directory.GetFiles(path, Expression))
+            Files.AddRange(Directory.GetFiles(path, Expression).Select(Function(f) f.Replace("/", "\")))
         Next
         Dim FileList = Files.Distinct().ToList
         FileList.Sort()
