@@ -168,6 +168,7 @@ Public Module GTAMenu
             .PositionY = Game.Resolution.Height * 0.8
             .TextScaleWidth = 0.3
             .TextScaleHeight = 0.35
+            .CentreText = True
             .Background = MENU_RECT
             .DrawText()
         End With
@@ -184,8 +185,7 @@ Public Module GTAMenu
         Dim y As Single = 0.08F
         For Each line As String In TXT_DISPLAIMER_LINES
             drawText(line, 0.12F, y, TEXT_COLOR_DAY)
-            ' A "~n~" inside a line starts another line on screen.
-            y += 0.03F * (1 + (line.Length - line.Replace("~n~", "").Length) \ 3)
+            y += 0.03F
         Next
     End Sub
 
