@@ -34,9 +34,9 @@ Module BestTimes
 			If getMouseWheel() < 0 And isWheel = False Then
 				MENU_SLOT_INJECTING = CStr(True)
 
-				menuItemDown()
+				If GTA_MENU_ITEM > 0 Then GTA_MENU_ITEM -= 1
 			ElseIf getMouseWheel() > 0 And isWheel = False Then
-				menuItemUp()
+				If GTA_MENU_ITEM + 1 < MENU_CURRENT_TOTAL_ITEMS Then GTA_MENU_ITEM += 1
 				MENU_SLOT_INJECTING = CStr(True)
 			End If
 			ismouseDOwn = False
@@ -110,9 +110,9 @@ Module BestTimes
 		Else
 			ismouseDOwn = False
 			If getMouseWheel() < 0 And isWheel = False Then
-				menuItemDown()
+				If GTA_MENU_ITEM > 0 Then GTA_MENU_ITEM -= 1
 			ElseIf getMouseWheel() > 0 And isWheel = False Then
-				menuItemUp()
+				If GTA_MENU_ITEM + 1 < MENU_CURRENT_TOTAL_ITEMS Then GTA_MENU_ITEM += 1
 			End If
 			isWheel = False
 		End If

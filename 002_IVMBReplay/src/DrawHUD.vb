@@ -90,6 +90,7 @@ Module DrawHUD
         drawMenu()
 
         HUD2.BackColor = Color.FromArgb(200, 20, 20, 20)
+        HUD2.ForeColor = Color.White
         HUD2.PositionY = 175
         HUD2.PositionX = Game.Resolution.Width / 2
         HUD2.Background = True

@@ -82,6 +82,7 @@ Public Module GTAMenu
     ''' </summary>
     Public Sub drawSimpleMenuSystemFull()
         If Not DISPLAY_OPTIONS Then Exit Sub
+        Dim group As MENU_GROUP_NAMES = MENU_GROUP_ID
         Select Case MENU_GROUP_ID
             Case MENU_GROUP_NAMES.Main : MENU_NAME = "Main Menu" : mainMenuNew()
             Case MENU_GROUP_NAMES.SlotsExtended : drawSlotsMenuExtended()
@@ -101,6 +102,8 @@ Public Module GTAMenu
             Case MENU_GROUP_NAMES.Models : MENU_NAME = "Models" : drawModelsMenu()
             Case MENU_GROUP_NAMES.Handling : MENU_NAME = "Handling" : checkHandlingEditor()
         End Select
+        ' A click that opened another group was followed by the old group's labels.
+        If MENU_GROUP_ID <> group Then clearMenu() : Exit Sub
         MENU_CURRENT_TOTAL_ITEMS = MENU_ITEMS.Count(Function(s) s <> "##")
 
         drawRow(MENU_NAME, 0.2F, TEXT_COLOR_DAY, RECT_COLOR)
@@ -118,8 +121,8 @@ Public Module GTAMenu
     End Sub
 
     ''' <summary>
-    ''' One row per bot with its name and current thought; a click selects the bot (CURRENT_BOT,
-    ''' as , and . do) and its row is ticked.
+    ''' One row per bot in REC_CAR2 with its name and current thought; a click selects the bot
+    ''' (CURRENT_BOT, as , and . do) and its row is ticked.
     ''' </summary>
     Public Sub drawThoughts()
         If Game.Mouse.isButtonDown(Windows.Forms.MouseButtons.Left) Then
@@ -135,7 +138,7 @@ Public Module GTAMenu
         End If
 
         For i = 0 To MENU_ITEMS.Length - 1
-            If i < BOT_NAMES.Count And i < BOT_CURRENT_THOUGHTS.Count Then
+            If i < REC_CAR2.Count And i < BOT_NAMES.Count And i < BOT_CURRENT_THOUGHTS.Count Then
                 MENU_ITEMS(i) = If(BOT_NAMES(i) = "", "Bot: " & i, BOT_NAMES(i)) & " ~y~" & BOT_CURRENT_THOUGHTS(i).mindset.ToString() & " " & BOT_CURRENT_THOUGHTS(i).mindval
             Else
                 MENU_ITEMS(i) = "##"

@@ -248,7 +248,7 @@ SKIP_CAR_SAVE:
         If (checkString <> "") Then GTAMenu.SEL_RECT_COLOR = parseColor(checkString)
         checkString = settings.GetValueString("RECT_COLOR", "GUI", "")
         If (checkString <> "") Then GTAMenu.RECT_COLOR = parseColor(checkString)
-        checkString = settings.GetValueString("TEXT_COLOR", "GUI", "")
+        checkString = settings.GetValueString("SEL_TEXT_COLOR", "GUI", "")
         If (checkString <> "") Then GTAMenu.SEL_TEXT_COLOR = parseColor(checkString)
 
 

@@ -37,7 +37,7 @@ namespace GTA
         internal static readonly Dictionary<int, string> Checkpoints = new Dictionary<int, string>();
         internal static int NextCheckpoint;
         internal static readonly Dictionary<string, object> Flags = new Dictionary<string, object>();
-        internal static string Timecycle, Sound;
+        internal static string Timecycle, Sound, TextColour = "255,255,255,255";
         internal static float TextScale = 0.3f;
         internal static bool Paused;
         internal static StringBuilder Output = new StringBuilder();
@@ -83,7 +83,7 @@ namespace GTA
             Ped.ResetHandles(); Object.ResetHandles();
             Time = 0; Rnd = new Random(1); Wheel = 0; MouseMove = PointF.Empty; NextCheckpoint = 0;
             Screen = new List<string>(); LastScreen = new List<string>();
-            DisplayText = null; Timecycle = null; Sound = null; Paused = false; TextScale = 0.3f;
+            DisplayText = null; Timecycle = null; Sound = null; Paused = false; TextScale = 0.3f; TextColour = "255,255,255,255";
             Game.TimeScale = 1;
             Output = new StringBuilder();
             InstallFolder = installFolder.TrimEnd('/', '\\');
