@@ -53,6 +53,8 @@ Public Class MenuTests
         s = host.Screen()
         Assert.Contains("text 0.055 0.2 Settings", s)
         Assert.DoesNotContain("UNLOAD", s)
+        Lines(host, "wheel 1", "hold LShiftKey", "wheel -1", "release LShiftKey")
+        Assert.Contains("text 0.5 0.8 Rec density: 3.5", host.Screen())
         Lines(host, "key OemMinus")
         Assert.Contains("text 0.055 0.2 Recording", host.Screen())
         Lines(host, "click")
