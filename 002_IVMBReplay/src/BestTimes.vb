@@ -7,7 +7,7 @@ Module BestTimes
 			' Acts once per press; the flag is cleared only after the button is released.
 			If ismouseDOwn = False Then
 				If GTA_MENU_ITEM = 0 Then
-					importScores(0, PATH_FILE(RRR_SLOT))
+					importScores(0, Val(PATH_FILE(RRR_SLOT)))
 					gotoMenu(MENU_GROUP_NAMES.Scores, False)
 				ElseIf GTA_MENU_ITEM = 1 Then
 					' Without a current vehicle the click does nothing and the menu stays put.
@@ -36,7 +36,7 @@ Module BestTimes
 
 				menuItemDown()
 			ElseIf getMouseWheel() > 0 And isWheel = False Then
-				menuItemUp()
+				If GTA_MENU_ITEM + 1 < MENU_CURRENT_TOTAL_ITEMS Then GTA_MENU_ITEM += 1
 				MENU_SLOT_INJECTING = CStr(True)
 			End If
 			ismouseDOwn = False
@@ -112,7 +112,7 @@ Module BestTimes
 			If getMouseWheel() < 0 And isWheel = False Then
 				menuItemDown()
 			ElseIf getMouseWheel() > 0 And isWheel = False Then
-				menuItemUp()
+				If GTA_MENU_ITEM + 1 < MENU_CURRENT_TOTAL_ITEMS Then GTA_MENU_ITEM += 1
 			End If
 			isWheel = False
 		End If

@@ -82,6 +82,7 @@ Public Module GTAMenu
     ''' </summary>
     Public Sub drawSimpleMenuSystemFull()
         If Not DISPLAY_OPTIONS Then Exit Sub
+        Dim group As MENU_GROUP_NAMES = MENU_GROUP_ID
         Select Case MENU_GROUP_ID
             Case MENU_GROUP_NAMES.Main : MENU_NAME = "Main Menu" : mainMenuNew()
             Case MENU_GROUP_NAMES.SlotsExtended : drawSlotsMenuExtended()
@@ -102,6 +103,9 @@ Public Module GTAMenu
             Case MENU_GROUP_NAMES.Handling : MENU_NAME = "Handling" : checkHandlingEditor()
         End Select
         MENU_CURRENT_TOTAL_ITEMS = MENU_ITEMS.Count(Function(s) s <> "##")
+        ' A click that opens another group clears the rows before the old group's Sub writes them
+        ' again, so they are cleared once more here; the new group fills only the rows it uses.
+        If MENU_GROUP_ID <> group Then clearMenu()
 
         drawRow(MENU_NAME, 0.2F, TEXT_COLOR_DAY, RECT_COLOR)
         For i = 0 To MENU_ITEMS.Length - 1

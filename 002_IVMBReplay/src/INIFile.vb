@@ -225,7 +225,7 @@ SKIP_CAR_SAVE:
         RRR_Common.SCRIPT_NAME = settings.GetValueString("REC_NAME", "GENERAL", "IVMB Replay")
         RRR_Common.AI_DISABLE_HIT_CHECK = settings.GetValueBool("AI_DISABLE_HIT_CHECK", "PLAYBACK", RRR_Common.AI_DISABLE_HIT_CHECK)
 
-        RRR_Common.AI_DISABLE_DANGEROUS_CURVES = settings.GetValueBool("AI_DISABLE_HIT_CHECK", "PLAYBACK", RRR_Common.AI_DISABLE_DANGEROUS_CURVES)
+        RRR_Common.AI_DISABLE_DANGEROUS_CURVES = settings.GetValueBool("AI_DISABLE_DANGEROUS_CURVES", "PLAYBACK", RRR_Common.AI_DISABLE_DANGEROUS_CURVES)
         RRRBot.CELL_SIZEX = settings.GetValueFloat("CELL_SIZE_X", "START_POSITIONS", RRRBot.CELL_SIZEX)
         RRRBot.CELL_SIZEY = settings.GetValueFloat("CELL_SIZE_Y", "START_POSITIONS", RRRBot.CELL_SIZEY)
 
@@ -311,7 +311,8 @@ SKIP_CAR_SAVE:
             End If
             RRRBot.NEW_RRR_LIST(slot).BOT_CAR_COMPONENTS(slotCounter) = settings.GetValueString("BOT_" & CStr(slotCounter), "AI_CAR_COMPONENTS", "")
             BOT_PED_COMPONENTS(slotCounter) = settings.GetValueString("BOT_" & CStr(slotCounter), "AI_PED_COMPONENTS", "")
-            BOT_MULTIPLIERS(slotCounter) = settings.GetValueFloat("BOT_" & CStr(slotCounter), "AI_MULTIPLIERS", 100)
+            ' The ini gives the multiplier in percent; it is kept as a factor, so 100 is 1.0.
+            BOT_MULTIPLIERS(slotCounter) = settings.GetValueFloat("BOT_" & CStr(slotCounter), "AI_MULTIPLIERS", 100) / 100
         Next
 
         Dim xytmp As Vector3

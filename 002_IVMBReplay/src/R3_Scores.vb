@@ -143,8 +143,6 @@ Module R3_Scores
         iniFile.Load()
 
 
-        Dim currentScoresTrack As String = iniFile.GetValueString(recordedScores.Items(0).Track, "BY_TRACK", "")
-        Dim currentScoresVehicle As String = iniFile.GetValueString(recordedScores.Items(0).Track, "BY_VEHICLE", "")
         Dim currIndex = 0
         For Each s As ScoreList.HighScoreData In recordedScores.Items
             Game.Console.Print("Driver : " & s.DriverName)
@@ -155,9 +153,9 @@ Module R3_Scores
                 Dim numCats As Integer = iniFile.GetCategoryNames.Length - 4
                 Game.Console.Print("Categories: " & numCats + currIndex)
 
-                Dim sTrack As String = currentScoresTrack & "," & numCats + currIndex
+                Dim sTrack As String = iniFile.GetValueString(Convert.ToString(s.Track), "BY_TRACK", "") & "," & numCats + currIndex
                 iniFile.SetValue(Convert.ToString(s.Track), "BY_TRACK", sTrack)
-                iniFile.SetValue(Convert.ToString(s.Car), "BY_VEHICLE", currentScoresVehicle & "," & numCats + currIndex)
+                iniFile.SetValue(Convert.ToString(s.Car), "BY_VEHICLE", iniFile.GetValueString(Convert.ToString(s.Car), "BY_VEHICLE", "") & "," & numCats + currIndex)
                 iniFile.SetValue("NAME", "HIGH_SCORE_" & numCats + currIndex, s.DriverName)
                 iniFile.SetValue("CAR", "HIGH_SCORE_" & numCats + currIndex, s.Car)
                 iniFile.SetValue("TRACK", "HIGH_SCORE_" & numCats + currIndex, s.Track)

@@ -478,7 +478,7 @@ Module RRR_CreateAndReload
                 ' ms ahead, the same length as the temporary action above.
                 BOT_STATE(Id) = 321
                 Native.Function.Call("START_PLAYBACK_RECORDED_CAR_USING_AI", RRRBot.REC_CAR2(Id), BOT_RRR_ID(Id))
-                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 100.0F)
+                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 1.0F)
                 BOT_SHOULD_RLD(Id) = True
                 RRRBot.BOT_AI(Id) = True
                 BOT_CURRENT_PT(Id) = 20
@@ -501,7 +501,7 @@ Module RRR_CreateAndReload
                 ' 871 marks a bot restarted from running playback. reloadListNow reads it as
                 ' "wait, do not reload again".
                 BOT_STATE(Id) = 871
-                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 100.0F)
+                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 1.0F)
                 BOT_SHOULD_RLD(Id) = False
                 BOT_CURRENT_PT(Id) = 20
                 RRRBot.BOT_AI(Id) = True

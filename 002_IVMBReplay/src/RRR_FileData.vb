@@ -392,7 +392,7 @@ Module RRR_FileData
             BOT_CURRENT_PT.Add(0)
             BOT_RRR_ID.Add(1)
             BOT_SHOULD_RLD.Add(0)
-            BOT_MAX_SPEED.Add(100)
+            BOT_MAX_SPEED.Add(1)
             RRRBot.BOT_CURRENT_POS.Add(New Vector3(0, 0, 0))
             SHOULD_SKIP.Add(0)
             SCORE_LIST.Add(0)
@@ -408,7 +408,7 @@ Module RRR_FileData
             INIFile.BOT_PED_COMPONENTS.Add("")
             INIFile.BOT_PED_TEXTURES.Add(1)
             CAM_OFFSETS_2.Add(New Vector3(0, 0, 0))
-            INIFile.BOT_MULTIPLIERS.Add(100)
+            INIFile.BOT_MULTIPLIERS.Add(1)
         Next
     End Sub
 

@@ -457,9 +457,9 @@ Public Class RecToMemory
         Select Case e.Key
             Case Keys.Q
                 If RRRBot.REC_CAR2.Count > RRR_Common.CURRENT_BOT Then
-                    ' Hands the selected bot to AI at playback speed 100.
+                    ' Hands the selected bot to AI at the recorded playback speed (1).
                     Native.Function.Call("CHANGE_PLAYBACK_TO_USE_AI", RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT))
-                    Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT), 100)
+                    Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT), 1)
                 End If
 
             Case Keys.J
@@ -575,9 +575,9 @@ Public Class RecToMemory
 
             Case Keys.Z
                 ' BOT_MAX_SPEED must hold at least three entries.
-                RRR_Common.BOT_MAX_SPEED.Item(0) = 100.0F
-                RRR_Common.BOT_MAX_SPEED.Item(1) = 100.0F
-                RRR_Common.BOT_MAX_SPEED.Item(2) = 100.0F
+                RRR_Common.BOT_MAX_SPEED.Item(0) = 1.0F
+                RRR_Common.BOT_MAX_SPEED.Item(1) = 1.0F
+                RRR_Common.BOT_MAX_SPEED.Item(2) = 1.0F
                 Dim vbv As GTA.base.iAddressableObject = Game.LocalPlayer.Character.CurrentVehicle
                 ' Prints the player vehicle's memory address in hex.
                 Game.Console.Print(Hex(vbv.MemoryAddress()))

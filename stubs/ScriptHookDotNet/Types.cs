@@ -64,7 +64,7 @@ namespace GTA
         internal static readonly Dictionary<int, string> Names = new Dictionary<int, string>();
         static Model()
         {
-            foreach (var s in ("ADMIRAL c,SULTAN c,INFERNUS c,BANSHEE c,TAXI c,PCJ b,PLAYER p,IG_NIKO p,IG_LUIS p,IG_JOHNNY p,M_Y_MULTIPLAYER p,F_Y_MULTIPLAYER p,M_Y_GMAF_HI_01 p," +
+            foreach (var s in ("ADMIRAL c,SULTAN c,INFERNUS c,BANSHEE c,TAXI c,PCJ b,PLAYER p,IG_NIKO p,IG_LUIS p,IG_JOHNNY p,M_Y_MULTIPLAYER p,F_Y_MULTIPLAYER p,M_Y_GMAF_HI_01 p,IG_JACOB p,IG_ROMAN p,IG_BRUCIE p," +
                 "MARKER x,MARKER2 x,MYTAG_A x,MYTAG_B x,MYTAG_D x").Split(','))
             {
                 var p = s.Split(' ');
