@@ -320,7 +320,7 @@ Module RRR_Checkpoints
                                                 recordedScores.Items(idx).ScoreTime = RRR_Common.SCORE_LIST(idx)
                                                 recordedScores.Items(idx).DriverName = RRR_Common.BOT_NAMES(idx2)
                                                 recordedScores.Items(idx).Car = CHandlingData.getVehicleName(RRRBot.REC_CAR2(idx2))
-                                                recordedScores.Items(idx).Track = RRR_Common.BOT_RRR_ID(idx2)
+                                                recordedScores.Items(idx).Track = RRR_Common.PATH_FILE(RRR_Common.BOT_RRR_ID(idx2))
 
                                                 DrawHUD.showInfo("Best time updated for " & RRR_Common.BOT_NAMES(idx2), False, 5000)
 

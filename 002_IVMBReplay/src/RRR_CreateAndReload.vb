@@ -101,10 +101,10 @@ Module RRR_CreateAndReload
                 RRRBot.REC_TIMER = getTimerA()
 
                 If newCar.Model.isCar Or newCar.Model.isBike Then
-                    ' Extras 1 to 9 are first set with flag 0, and then only the listed ones get
-                    ' flag 1.
+                    ' Extras 1 to 9 are first turned off (flag 1), and then only the listed ones are
+                    ' turned on again (flag 0), as saveBot lists the enabled extras.
                     For iC = 1 To 9
-                        Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, iC, 0)
+                        Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, iC, 1)
                     Next
                     sCarComponents = RRRBot.NEW_RRR_LIST(ID).BOT_CAR_COMPONENTS(RRRBot.NEW_RRR_LIST(ID).CREATED_BOTS)
                     CarComponents = sCarComponents.Split(",")
@@ -115,7 +115,7 @@ Module RRR_CreateAndReload
                             If IsNumeric(CarComponents(i)) Then
                                 Game.Console.Print("Setting up custom extras")
                                 If Int32.Parse(CarComponents(i)) > 0 Then
-                                    Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, Int32.Parse(CarComponents(i)), 1)
+                                    Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, Int32.Parse(CarComponents(i)), 0)
                                 End If
 
                             End If

@@ -593,7 +593,7 @@ Public Class RecToMemory
                     End If
                 End If
             Case Keys.H
-                RRR_Common.CHECKPOINT_PT = RRR_FileData.readPosFromMemory(1, 5)
+                RRR_Common.CHECKPOINT_PT = RRR_FileData.readPosFromMemory(RRR_Common.RRR_SLOT, 5)
 
                 DrawHUD.showInfo("Set checkpoint", False, 5000)
             Case Keys.End
