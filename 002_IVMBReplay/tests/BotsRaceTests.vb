@@ -38,12 +38,17 @@ Public Class BotsRaceTests
         AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "IVMBReplay.net").GetType("IVMB_Replay.RRR_Common").GetField("lastTick").SetValue(Nothing, 0)
         Run(h, "wait 30|key Delete|slot 1|load 1 1|key F9|wait 1")
         If Not h.Screen().Contains("text 0.055 0.2 ") Then Run(h, "key F1")
-        Do
-            Run(h, "key OemMinus")
-        Loop Until h.Screen().Contains("text 0.055 0.2 Main Menu")
+        ToMain(h)
         Run(h, "click")
         Return h
     End Function
+
+    ' Steps back through the menu groups to the main menu, its first row selected.
+    Private Shared Sub ToMain(h As GameHost.Host)
+        Do
+            Run(h, "key OemMinus")
+        Loop Until h.Screen().Contains("text 0.055 0.2 Main Menu")
+    End Sub
 
     Private Shared Function Bots() As Vehicle()
         Return World.GetAllVehicles().Where(Function(v) v <> Game.LocalPlayer.Character.CurrentVehicle).ToArray()
@@ -176,10 +181,14 @@ Public Class BotsRaceTests
         Assert.Equal(3, Bots().Length)
         Run(h, "key Delete|wait 1")
         Assert.Empty(Bots())
-        Run(h, "load 1 1|wait 1|click")
+        ' One bot and the markers of Extras > Exprimental path, then the main menu's UNLOAD.
+        Run(h, "load 1 1|wait 1|click|key OemMinus|3*wheel 1|click|5*wheel 1|click|wait 5")
         Assert.Single(Bots())
-        Run(h, "key OemMinus|4*wheel 1|click")
+        Assert.NotEmpty(World.GetAllObjects())
+        ToMain(h)
+        Run(h, "4*wheel 1|click")
         Assert.Empty(Bots())
+        Assert.Empty(World.GetAllObjects())
         Assert.Equal(0, SlotStatus())
     End Sub
 
