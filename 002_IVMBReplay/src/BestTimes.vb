@@ -7,7 +7,7 @@ Module BestTimes
 			' Acts once per press; the flag is cleared only after the button is released.
 			If ismouseDOwn = False Then
 				If GTA_MENU_ITEM = 0 Then
-					importScores(0, PATH_FILE(RRR_SLOT))
+					importScores(0, Val(PATH_FILE(RRR_SLOT)))
 					gotoMenu(MENU_GROUP_NAMES.Scores, False)
 				ElseIf GTA_MENU_ITEM = 1 Then
 					' Without a current vehicle the click does nothing and the menu stays put.

@@ -101,10 +101,10 @@ Module RRR_CreateAndReload
                 RRRBot.REC_TIMER = getTimerA()
 
                 If newCar.Model.isCar Or newCar.Model.isBike Then
-                    ' Extras 1 to 9 are first set with flag 0, and then only the listed ones get
-                    ' flag 1.
+                    ' Extras 1 to 9 are first turned off (flag 1), and then only the listed ones are
+                    ' turned on again (flag 0), as saveBot lists the enabled extras.
                     For iC = 1 To 9
-                        Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, iC, 0)
+                        Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, iC, 1)
                     Next
                     sCarComponents = RRRBot.NEW_RRR_LIST(ID).BOT_CAR_COMPONENTS(RRRBot.NEW_RRR_LIST(ID).CREATED_BOTS)
                     CarComponents = sCarComponents.Split(",")
@@ -115,7 +115,7 @@ Module RRR_CreateAndReload
                             If IsNumeric(CarComponents(i)) Then
                                 Game.Console.Print("Setting up custom extras")
                                 If Int32.Parse(CarComponents(i)) > 0 Then
-                                    Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, Int32.Parse(CarComponents(i)), 1)
+                                    Native.Function.Call("TURN_OFF_VEHICLE_EXTRA", newCar, Int32.Parse(CarComponents(i)), 0)
                                 End If
 
                             End If
@@ -478,7 +478,7 @@ Module RRR_CreateAndReload
                 ' ms ahead, the same length as the temporary action above.
                 BOT_STATE(Id) = 321
                 Native.Function.Call("START_PLAYBACK_RECORDED_CAR_USING_AI", RRRBot.REC_CAR2(Id), BOT_RRR_ID(Id))
-                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 100.0F)
+                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 1.0F)
                 BOT_SHOULD_RLD(Id) = True
                 RRRBot.BOT_AI(Id) = True
                 BOT_CURRENT_PT(Id) = 20
@@ -501,7 +501,7 @@ Module RRR_CreateAndReload
                 ' 871 marks a bot restarted from running playback. reloadListNow reads it as
                 ' "wait, do not reload again".
                 BOT_STATE(Id) = 871
-                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 100.0F)
+                Native.Function.Call("SET_PLAYBACK_SPEED", RRRBot.REC_CAR2(Id), 1.0F)
                 BOT_SHOULD_RLD(Id) = False
                 BOT_CURRENT_PT(Id) = 20
                 RRRBot.BOT_AI(Id) = True
