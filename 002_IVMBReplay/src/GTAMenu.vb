@@ -105,9 +105,6 @@ Public Module GTAMenu
         ' A click that opened another group was followed by the old group's labels.
         If MENU_GROUP_ID <> group Then clearMenu() : Exit Sub
         MENU_CURRENT_TOTAL_ITEMS = MENU_ITEMS.Count(Function(s) s <> "##")
-        ' A click that opens another group clears the rows before the old group's Sub writes them
-        ' again, so they are cleared once more here; the new group fills only the rows it uses.
-        If MENU_GROUP_ID <> group Then clearMenu()
 
         drawRow(MENU_NAME, 0.2F, TEXT_COLOR_DAY, RECT_COLOR)
         For i = 0 To MENU_ITEMS.Length - 1
