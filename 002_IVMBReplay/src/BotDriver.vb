@@ -87,7 +87,7 @@ Public Class BotDriver
             ' An existing file opens the overwrite prompt instead of being written; otherwise the
             ' record is exported at once.
             INIFile.saveBot(PATH_FILE(RRR_SLOT), False)
-            If IO.File.Exists(GTA.Game.InstallFolder & BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt") Then
+            If IO.File.Exists(GTA.Game.InstallFolder & "\scripts\" & BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt") Then
                 OVERWRITE_QUESTION = True
             Else
                 BOTS(0).exportRecord(BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt")
@@ -197,9 +197,10 @@ Public Class BotDriver
     ''' <summary>
     ''' Shows the checkpoint 2 units above the first point once playback is within the last 20
     ''' points. With 100 points it shows when REC_CURRENT(0) exceeds 80. Tracks under 20 points
-    ''' leave it untouched.
+    ''' leave it untouched. A missing checkpoint is made here, pointing along the track.
     ''' </summary>
     Sub drawFinishLine()
+        If EDIT_CHECKPOINT Is Nothing AndAlso BOTS(0).REC_POS.Count >= 20 Then EDIT_CHECKPOINT = New MissionCheckpoint(BOTS(0).REC_POS(0), BOTS(0).REC_POS(1), 4.0F, Drawing.Color.White)
         If EDIT_CHECKPOINT Is Nothing = False Then
             If BOTS(0).REC_POS.Count - 20 < 0 Then Exit Sub
             If BOTS(0).REC_CURRENT(0) > BOTS(0).REC_POS.Count - 20 Then

@@ -70,7 +70,7 @@ Module Files
                     If File.Exists(Game.InstallFolder & "\scripts\" & InterCom.BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt") Then
                         RRRBot.OVERWRITE_QUESTION = True
                     Else
-                        InterCom.BOTS(0).exportRecord("\scripts\" & InterCom.BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt")
+                        InterCom.BOTS(0).exportRecord(InterCom.BOTS(0).PATH_DIR & PATH_FILE(RRR_SLOT) & ".txt")
                     End If
                 ElseIf GTA_MENU_ITEM = 4 Then
 

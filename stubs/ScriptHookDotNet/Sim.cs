@@ -126,6 +126,8 @@ namespace GTA
                     else if (s) v.speed = Math.Max(-10, v.speed - 15 * dt);
                     else v.speed -= Math.Sign(v.speed) * Math.Min(Math.Abs(v.speed), 2 * dt);
                     v.heading += turn * 60 * dt;
+                    *(float*)(v.address + 0x10CC) = s ? 1 : 0;   // brake pedal and steering of the driven car
+                    *(float*)(v.address + 0x10D8) = turn * 0.5f;
                 }
                 v.pos += v.Forward * v.speed * dt;
             }
