@@ -165,14 +165,19 @@ Public Class TrackTests
     Public Sub SettingsComeFromTheIdIniAndMenusAndConsoleChangeThem()
         Dim h = StartWithTrack()
         File.WriteAllText(Game.InstallFolder & "/scripts/mbreplay/5.ini", String.Join(vbLf,
-            "[GENERAL]", "REC_DENSITY=6", "REC_NAME=Track Five", "[COMMANDS]", "MENU_OPEN=F2",
+            "[GENERAL]", "REC_DENSITY=6", "REC_NAME=Track Five", "DIR_PATH=\mbreplay\other\", "[COMMANDS]", "MENU_OPEN=F2",
             "[GUI]", "RECT_COLOR=200,0,0,255", "[PLAYBACK]", "AI_DISABLE_HIT_CHECK=True",
-            "AI_DISABLE_DANGEROUS_CURVES=False", "[AI_NAMES]", "BOT_0=Zed"))
+            "AI_DISABLE_DANGEROUS_CURVES=False", "[AI_NAMES]", "BOT_0=Zed", "[BEST_TIMES]", "Zed=1000"))
+        Directory.CreateDirectory(Game.InstallFolder & "/scripts/mbreplay/other")
+        File.Copy(Recordings() & "carrec040.rrr", Game.InstallFolder & "/scripts/mbreplay/other/carrec041.rrr")
         Run(h, "load 40 1|file 5|key F9|wait 1")
         Assert.Contains("loading: \scripts\mbreplay\5.ini", h.Output)
         Assert.Contains("text 0.45 0.243 Track Five", h.Screen())
+        Assert.Contains("Loaded 1 high scores...1", h.Output)
         Assert.False(CBool(ModField("RRR_Common", "AI_DISABLE_DANGEROUS_CURVES")))
         Assert.Equal("Zed", ModField("RRR_Common", "BOT_NAMES")(0))
+        Run(h, "load 41 3")
+        Assert.DoesNotContain("File does not exists", h.Output)
         Run(h, "key F2")
         Assert.Contains("rect 0.175 0.215 0.25 0.033 0,0,255,200", h.Screen())
         ToMain(h)
