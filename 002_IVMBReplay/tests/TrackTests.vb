@@ -100,7 +100,6 @@ Public Class TrackTests
     <Fact>
     Public Sub RecordingMenuStartsStopsAndExports()
         Dim h = StartWithTrack()
-        File.Delete(Recordings() & "32.txt")
         Run(h, "file 32")
         ToMain(h)
         Run(h, "wheel 1|wait 1|click")
