@@ -499,6 +499,7 @@ Module RRR_FileData
                 If Game.Exists(o) Then o.Delete()
             End If
         Next
+        loadDriverSlots()
         RRRBot.addRRR(1)
 
     End Sub
