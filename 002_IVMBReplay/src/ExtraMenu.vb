@@ -199,10 +199,10 @@ Module ExtraMenu
         For l = 0 To 250 Step 1
 
 
-            ' Each 188-byte entry starts with its name hash. The scan starts at getStruct(0),
-            ' which includes SELECTED_TIMECYC_ID, and ends at the first zero hash or after 251
-            ' entries.
-            Dim a As Integer = GetInt(l * 188, getStruct(0))
+            ' Each 188-byte entry starts with its name hash. The scan starts at the table's first
+            ' entry (getStruct(0) less SELECTED_TIMECYC_ID), so rows match entries whatever was
+            ' selected, and ends at the first zero hash or after 251 entries.
+            Dim a As Integer = GetInt(l * 188, getStruct(0) - SELECTED_TIMECYC_ID)
             Dim b As HashContainer = Nothing
             b.Int32 = a
 
@@ -329,7 +329,7 @@ Module ExtraMenu
             If Game.isKeyPressed(Keys.PageDown) Then
                 GTA.Native.Function.Call("SET_TIMECYCLE_MODIFIER", actualName)
 
-                SELECTED_TIMECYC_ID = (r)
+                SELECTED_TIMECYC_ID = (r) * 188
             End If
         End If
 

@@ -65,6 +65,7 @@ Public Class RecToMemory
         End If
     End Sub
     Public isBackDown As Boolean = False
+    Dim GAME_PAUSED As Boolean = False
     Dim pre_hooked_off As Int32 = 0
     Dim HOOKED_ADDRESS As Int32 = 0
     Public Sub New()
@@ -637,10 +638,11 @@ Public Class RecToMemory
                 End If
             Case Keys.Pause
 
-                RRRBot.IS_PAUSED = Not RRRBot.IS_PAUSED
+                ' Its own flag: RRRBot.IS_PAUSED is the race's pause, set while bots wait on the grid.
+                GAME_PAUSED = Not GAME_PAUSED
                 ' Script pausing is switched off around Game.Pause, so this handler still receives
                 ' the key that unpauses.
-                If RRRBot.IS_PAUSED Then
+                If GAME_PAUSED Then
                     Common.debugThis("GAME SIMULATION PAUSED", "")
                     Native.Function.Call("ALLOW_THIS_SCRIPT_TO_BE_PAUSED", False)
                     Game.Pause()

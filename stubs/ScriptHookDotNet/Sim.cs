@@ -77,6 +77,7 @@ namespace GTA
             foreach (var v in Vehicles.ToList()) v.Remove();
             foreach (var p in Peds.ToList()) { p.Remove(); Image.Free(p.address); }
             foreach (var o in Objects.ToList()) { o.Remove(); Image.Free(o.address); }
+            foreach (var c in Cameras.ToList()) c.Delete();   // a camera kept by the mod no longer exists
             Peds.Clear(); Objects.Clear(); Blips.Clear(); Cameras.Clear(); Scripts.Clear();
             Checkpoints.Clear(); Flags.Clear(); KeysDown.Clear(); MouseDown.Clear();
             for (int i = 0; i < Image.SlotCount * 16; i++) ((byte*)(Image.Base + Image.RecordingSlots))[i] = 0;
@@ -101,8 +102,10 @@ namespace GTA
         {
             Time += Step;
             Screen = new List<string>();
-            foreach (var k in pressed) foreach (var s in Scripts.ToList()) s.RaiseKeyDown(k);
-            foreach (var s in Scripts.ToList()) s.RaiseTick();
+            // While paused, scripts run only if they asked not to be paused.
+            bool run = !Paused || false.Equals(Flags.TryGetValue("script_pausable", out var p) ? p : null);
+            if (run) foreach (var k in pressed) foreach (var s in Scripts.ToList()) s.RaiseKeyDown(k);
+            if (run) foreach (var s in Scripts.ToList()) s.RaiseTick();
             if (!Paused) Move(Step / 1000f * Game.TimeScale);
             foreach (var s in Scripts.ToList()) s.RaisePerFrameDrawing();
             if (DisplayText != null && Time <= DisplayUntil) Screen.Add("display " + DisplayText);
