@@ -10,7 +10,7 @@ Public Class CameraPauseEditorTests
     End Function
 
     Private Shared Function Shows(host As GameHost.Host, line As String) As Boolean
-        Return host.Screen().Split({Environment.NewLine}, StringSplitOptions.None).Contains(line)
+        Return host.Screen().Split({Environment.NewLine}, StringSplitOptions.None).Any(Function(l) l = line Or l.StartsWith(line & " colour="))
     End Function
 
     Private Shared Sub Click(host As GameHost.Host)
