@@ -75,7 +75,7 @@ Module RRR_CreateAndReload
 
                 If Native.Function.Call(Of Boolean)("IS_PLAYBACK_GOING_ON_FOR_CAR", newCar, ID) Then
                     Game.Console.Print("Car is already playing recording")
-                    Exit Sub
+                    is_loading_new_bot = False : Exit Sub
                 End If
                 BOT_ID = 0
                 ' BOT_ID is the car's index in REC_CAR2. BOT_RRR_ID, BOT_AI, colours, models,
@@ -87,7 +87,7 @@ Module RRR_CreateAndReload
                     BOT_ID = RRRBot.REC_CAR2.Count - 1
                 Else
                     Game.Console.Print("Car is somehow already created... Quitting")
-                    Exit Sub
+                    is_loading_new_bot = False : Exit Sub
                 End If
                 RRRBot.BOT_AI(BOT_ID) = False
                 RRRBot.IS_CLEARED = False
@@ -184,7 +184,7 @@ Module RRR_CreateAndReload
                 Else
                     Game.Console.Print("Error creating ped : " & BOT_MODELS(BOT_ID))
                     ' Without a driver, no playback is started for this car.
-                    Exit Sub
+                    is_loading_new_bot = False : Exit Sub
                 End If
 
                 ' Looped bots start and pause at once, with no grid placement.
