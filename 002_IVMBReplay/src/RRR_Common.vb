@@ -11,8 +11,8 @@ Module RRR_Common
 
 
     ''' <summary>
-    ''' Nothing here sets defaults: flags start False, numbers at 0, and strings and objects
-    ''' other than the collections as Nothing until assigned.
+    ''' Only RRR_SLOT has a default (1, the first slot): flags start False, numbers at 0, and
+    ''' strings and objects other than the collections as Nothing until assigned.
     ''' </summary>
     Public IS_GAME_HACKED_CAM As Boolean
     Public CURRENT_BOT As Integer ' Current bot for bot thoughts!
@@ -54,7 +54,7 @@ Module RRR_Common
     Public tickCount As Integer
     Public cPos As Vector3
     Public CHECKPOINT_PT As Vector3
-    Public RRR_SLOT As Integer
+    Public RRR_SLOT As Integer = 1
     Public reloadCount As Integer
     Public reloadList As New Collections.ObjectModel.Collection(Of Integer)
     Public SKIP_ID As Integer

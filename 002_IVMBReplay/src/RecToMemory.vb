@@ -434,7 +434,7 @@ Public Class RecToMemory
             End If
         End If
         If RRR_Common.FILE_EDITING_ON Then
-            If e.Key >= Keys.D0 And e.Key < Keys.D9 Then
+            If e.Key >= Keys.D0 And e.Key <= Keys.D9 Then
                 RRR_Common.FILE_EDITED_NAME &= Convert.ToChar(Native.Function.Call(Of String)("ASCII_INT_TO_STRING", Int32.Parse(e.Key)))
                 DrawHUD.showInfo("~y~" & RRR_Common.FILE_EDITED_NAME, False, 5000)
             End If
