@@ -529,10 +529,11 @@ NextBot:
         Next
     End Sub
     ''' <summary>
-    ''' Each call appends eleven new records, each with its own full set of driver slots.
+    ''' Each call appends fifty-one new records (indexed by slot, 1 to 50), each with its own full
+    ''' set of driver slots.
     ''' </summary>
     Sub addRRR(ByVal ID As Integer)
-        For x = 0 To 10
+        For x = 0 To 50
             NEW_RRR_LIST.Add(New ExtendedRRR())
         Next
     End Sub
@@ -546,7 +547,7 @@ NextBot:
         ' index 0.
         Dim x As Integer = 1
         For Each val As ExtendedRRR In NEW_RRR_LIST
-            clearRecMem(True, x)
+            If x <= 50 Then clearRecMem(True, x)
             val.clear()
             val.CREATED_BOTS = 0
             x += 1

@@ -52,13 +52,14 @@ Public Class SlotTests
         Assert.Contains("Track has length of : 1.4773", host.Output)
         Assert.Contains("Track has 17 slow curves.", host.Output)
         Dim ptr = Cell(1, 4)
-        For Each l In {"load 1 1", "load 2 3", "load x 3", "key 3", "load 1 1"}
+        For Each l In {"load 1 1", "load 2 3", "load x 3", "load 1 50", "key 3", "load 1 1"}
             host.Line(l)
         Next
         Assert.Contains("Clear slot before loading another file.", host.Output)
         Assert.Contains("File does not exists at", host.Output)
         Assert.Contains("Wait until playback is finished. Code: 1 : 2", host.Output)
-        Assert.Equal({ptr, 0, 0}, {Cell(1, 4), Cell(3, 4), Cell(3, 12)})
+        Assert.Equal({ptr, 0, 0, 1}, {Cell(1, 4), Cell(3, 4), Cell(3, 12), Cell(50, 12)})
+        Assert.Equal(2, Split(host.Output, "slow curves.").Length - 1)
     End Sub
 
     <Fact>
