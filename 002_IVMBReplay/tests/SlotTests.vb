@@ -65,7 +65,7 @@ Public Class SlotTests
     <Fact>
     Public Sub ImportFromTheFilesMenuLoadsTheClickedFile()
         Dim host = Loaded()
-        host.Line("key 4")
+        host.Line("key 4") ' clears slot 1
         host.Line("file 1")
         host.Line("key F1")
         Menu(host, 0, 0, 0)
@@ -85,6 +85,7 @@ Public Class SlotTests
             host.Line(l)
         Next
         Assert.Contains("Setting RRR slot to 50", host.Screen())
+        ' In a car the digits also act on the slot: 9 starts it looped, hence "Playing" below.
         For Each l In {"slot 1", "key Multiply", "key 9", "key 2", "key Back", "key 6", "key Return"}
             host.Line(l)
         Next
