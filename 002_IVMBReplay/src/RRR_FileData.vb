@@ -71,7 +71,6 @@ Module RRR_FileData
         If fname.Length = 2 Then fname = "0" & fname
 
         GTA.Game.Console.Print("Trying to load file: carrec" & fname & ".rrr")
-        If InterCom.BOTS.Count > 0 Then PATH_FILE(pos) = fname
         If Not File.Exists(GTA.Game.InstallFolder + "\" + "scripts\" + InterCom.BOTS(0).PATH_DIR + "carrec" + fname + ".rrr") Then
             GTA.Game.Console.Print("File does not exists at " & GTA.Game.InstallFolder + "\" + "scripts\" + InterCom.BOTS(0).PATH_DIR + "carrec" + fname + ".rrr")
             showInfo("File does not exists", False, 5000)
@@ -86,6 +85,7 @@ Module RRR_FileData
             showInfo("Clear slot before loading another file.", False, 5000)
             Return 0
         End If
+        If InterCom.BOTS.Count > 0 Then PATH_FILE(pos) = fname
         LoadedRRR = loadRRR(RRR)
         If LoadedRRR = 0 Then
             GTA.Game.Console.Print("Invalid file size or file corrupted")

@@ -52,9 +52,12 @@ Public Class SlotTests
         Assert.Contains("Track has length of : 1.4773", host.Output)
         Assert.Contains("Track has 17 slow curves.", host.Output)
         Dim ptr = Cell(1, 4)
-        For Each l In {"load 1 1", "load 2 3", "load x 3", "load 1 50", "key 3", "load 1 1"}
+        IO.File.Copy(Game.InstallFolder & "/scripts/mbreplay/recordings/carrec001.rrr", Game.InstallFolder & "/scripts/mbreplay/recordings/carrec002.rrr")
+        For Each l In {"load 2 1", "load 7 3", "load x 3", "load 1 50", "key 3", "load 1 1", "key F1"}
             host.Line(l)
         Next
+        Menu(host, 0)
+        Assert.Contains("Import ( 001 )", host.Screen())
         Assert.Contains("Clear slot before loading another file.", host.Output)
         Assert.Contains("File does not exists at", host.Output)
         Assert.Contains("Wait until playback is finished. Code: 1 : 2", host.Output)
