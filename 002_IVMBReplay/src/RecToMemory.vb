@@ -323,7 +323,7 @@ Public Class RecToMemory
         GTAMenu.displayVeryLongText()
         RRR_Checkpoints.drawDangerous()
         Dim PLAYER_POSA As Int32 = 1
-        If updaterTick > Common.getTimerA + 100 Then
+        If updaterTick < Common.getTimerA + 100 Then
             RRR_Checkpoints.getPlayersPosInRecord(Game.LocalPlayer.Character.CurrentVehicle, 1)
             If (RRR_Checkpoints.MARKERS.Count > RRR_Common.PLAYERS_POS) Then Native.Function.Call("SET_OBJECT_LIGHTS", RRR_Checkpoints.MARKERS.Item(RRR_Common.PLAYERS_POS), False)
             updaterTick = Common.getTimerA + 1000

@@ -30,6 +30,14 @@ namespace MemBiter
         public static void* jg(uint size)
         {
             long length = (size + 16L + 0xFFF) & ~0xFFFL;
+            // A freed block of the same length is used again, zeroed, before new memory is mapped.
+            if (freed.TryGetValue(length, out Stack<long> same) && same.Count > 0)
+            {
+                byte* b = (byte*)same.Pop();
+                for (long i = 16; i < length; i++)
+                    b[i] = 0;
+                return b + 16;
+            }
             for (int tries = 0; tries < 0x4000; tries++)
             {
                 if (nextAddress + length > 0x80000000L)
@@ -54,9 +62,16 @@ namespace MemBiter
         {
             if (p == null)
                 return;
+            // Like a heap's free, the memory stays mapped: a pointer the game still holds reads
+            // stale data instead of faulting.
             byte* block = (byte*)p - 16;
-            munmap((IntPtr)block, (UIntPtr)(ulong)*(long*)block);
+            long length = *(long*)block;
+            if (!freed.ContainsKey(length))
+                freed[length] = new Stack<long>();
+            freed[length].Push((long)block);
         }
+
+        static readonly Dictionary<long, Stack<long>> freed = new Dictionary<long, Stack<long>>();
 
         public static void ji(int p)
         {
