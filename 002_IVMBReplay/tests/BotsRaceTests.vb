@@ -6,21 +6,6 @@ Imports GTA
 ''' </summary>
 Public Class BotsRaceTests
 
-    ' Input lines split at "|"; "click" is one left click. "N*line" repeats a line N times.
-    Private Shared Sub Run(h As GameHost.Host, lines As String)
-        For Each l In lines.Split("|"c)
-            Dim n As Integer = 1
-            If l.Contains("*") Then n = CInt(l.Split("*"c)(0)) : l = l.Split("*"c)(1)
-            For i = 1 To n
-                If l = "click" Then
-                    h.Line("mouse left down") : h.Line("wait 1") : h.Line("mouse left up") : h.Line("wait 1")
-                Else
-                    h.Line(l)
-                End If
-            Next
-        Next
-    End Sub
-
     ''' <summary>
     ''' A fresh host whose mbreplay.ini gets the (pattern, replacement) pairs first, with carrec001
     ''' in slot 1, F9 pressed and the menu's Playback group open.
@@ -35,20 +20,12 @@ Public Class BotsRaceTests
         File.WriteAllText(ini, text)
         ' The AI tick waits for a time of an earlier host's clock, and Delete clears the bots that
         ' earlier hosts left in the mod's shared lists.
-        AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "IVMBReplay.net").GetType("IVMB_Replay.RRR_Common").GetField("lastTick").SetValue(Nothing, 0)
+        ModType("RRR_Common").GetField("lastTick").SetValue(Nothing, 0)
         Run(h, "wait 30|key Delete|slot 1|load 1 1|key F9|wait 1")
-        If Not h.Screen().Contains("text 0.055 0.2 ") Then Run(h, "key F1")
         ToMain(h)
         Run(h, "click")
         Return h
     End Function
-
-    ' Steps back through the menu groups to the main menu, its first row selected.
-    Private Shared Sub ToMain(h As GameHost.Host)
-        Do
-            Run(h, "key OemMinus")
-        Loop Until h.Screen().Contains("text 0.055 0.2 Main Menu")
-    End Sub
 
     Private Shared Function Bots() As Vehicle()
         Return World.GetAllVehicles().Where(Function(v) v <> Game.LocalPlayer.Character.CurrentVehicle).ToArray()

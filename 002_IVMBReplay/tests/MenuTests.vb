@@ -15,7 +15,7 @@ Public Class MenuTests
     End Function
 
     Private Shared Function Reset(host As GameHost.Host) As GameHost.Host
-        Dim menu As Type = AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "IVMBReplay.net").GetType("IVMB_Replay.GTAMenu")
+        Dim menu As Type = ModType("GTAMenu")
         For Each f In {"DISPLAY_OPTIONS", "SHOW_LONG_TEXT", "ismouseDOwn", "isWheel", "MENU_GROUP_ID", "LONG_TEXT_DELAY", "dblClickCheck"}
             Dim field = menu.GetField(f)
             field.SetValue(Nothing, Activator.CreateInstance(field.FieldType))

@@ -18,11 +18,10 @@ Public Class SlotTests
     ''' <summary>Fresh host with carrec001 in slot 1 (no Z offset) and the menu closed on its main group.</summary>
     Shared Function Loaded() As GameHost.Host
         Dim host = TestHost.Start()
-        Dim m = AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "IVMBReplay.net")
-        m.GetType("IVMB_Replay.GTAMenu").GetField("DISPLAY_OPTIONS").SetValue(Nothing, False)
-        m.GetType("IVMB_Replay.GTAMenu").GetField("MENU_GROUP_ID").SetValue(Nothing, 0)
-        m.GetType("IVMB_Replay.GTAMenu").GetMethod("clearMenu").Invoke(Nothing, Nothing)
-        m.GetType("IVMB_Replay.RRR_Common").GetField("WEB_CAM").SetValue(Nothing, Nothing)
+        ModType("GTAMenu").GetField("DISPLAY_OPTIONS").SetValue(Nothing, False)
+        ModType("GTAMenu").GetField("MENU_GROUP_ID").SetValue(Nothing, 0)
+        ModType("GTAMenu").GetMethod("clearMenu").Invoke(Nothing, Nothing)
+        ModType("RRR_Common").GetField("WEB_CAM").SetValue(Nothing, Nothing)
         For Each l In {"wait 2", "f 0", "slot 1", "load 1 1"}
             host.Line(l)
         Next

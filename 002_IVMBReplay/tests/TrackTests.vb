@@ -6,26 +6,12 @@ Imports GTA
 ''' </summary>
 Public Class TrackTests
 
-    ' Input lines split at "|"; "click" is one left click, "N*line" repeats a line N times.
-    Private Shared Sub Run(h As GameHost.Host, lines As String)
-        For Each l In lines.Split("|"c)
-            Dim n As Integer = 1
-            If l.Contains("*") Then n = CInt(l.Split("*"c)(0)) : l = l.Split("*"c)(1)
-            For i = 1 To n
-                If l = "click" Then l = "mouse left down|wait 1|mouse left up|wait 1"
-                For Each p In l.Split("|"c)
-                    h.Line(p)
-                Next
-            Next
-        Next
-    End Sub
-
     Private Shared Function Recordings() As String
         Return Game.InstallFolder & "/scripts/mbreplay/recordings/"
     End Function
 
     Private Shared Function ModField(typeName As String, name As String) As Object
-        Return AppDomain.CurrentDomain.GetAssemblies().First(Function(a) a.GetName().Name = "IVMBReplay.net").GetType("IVMB_Replay." & typeName).GetField(name).GetValue(Nothing)
+        Return ModType(typeName).GetField(name).GetValue(Nothing)
     End Function
 
     ' A fresh host with no bots, the menu closed and carrec040.rrr: 30 frames 5 apart going north
@@ -47,13 +33,6 @@ Public Class TrackTests
         Return h
     End Function
 
-    ' Opens the menu and steps back through the groups to the main menu, its first row selected.
-    Private Shared Sub ToMain(h As GameHost.Host)
-        If Not h.Screen().Contains("text 0.055 0.2 ") Then Run(h, "key F1")
-        Do
-            Run(h, "key OemMinus")
-        Loop Until h.Screen().Contains("text 0.055 0.2 Main Menu")
-    End Sub
 
     <Fact>
     Public Sub F10RecordsTheDriveAndHomeExportsAsksBeforeOverwritingAndTheRrrPlaysBack()
