@@ -206,8 +206,12 @@ SKIP_CAR_SAVE:
         InterCom.BOTS(0).DRAW_TRACK = settings.GetValueBool("DRAW_TRACK", "GENERAL", InterCom.BOTS(0).DRAW_TRACK)
 
         ' Must be read before the per-bot loops below, which run from 0 to MAX_DRIVERS inclusive.
-        ' Every per-bot array and collection therefore needs MAX_DRIVERS + 1 entries.
+        ' Every per-bot list needs MAX_DRIVERS + 1 entries, so shorter ones are filled again.
         InterCom.MAX_DRIVERS = settings.GetValueInteger("MAX_DRIVERS", "GENERAL", InterCom.MAX_DRIVERS)
+        If RRR_Common.BOT_NAMES.Count <= InterCom.MAX_DRIVERS Then RRR_FileData.loadDriverSlots()
+        For Each rrr As RRRBot.ExtendedRRR In RRRBot.NEW_RRR_LIST
+            If rrr.AI_CAR_MODELS.Count <= InterCom.MAX_DRIVERS Then rrr.loadDriverSlots()
+        Next
 
         InterCom.RRR_BREAK_FIX = settings.GetValueFloat("AI_BREAK_FIX", "PLAYBACK", InterCom.RRR_BREAK_FIX)
         InterCom.RRR_SPEED_FIX = settings.GetValueFloat("AI_SPEED_FIX", "PLAYBACK", InterCom.RRR_SPEED_FIX)

@@ -75,19 +75,11 @@ Module InterCom
     End Sub
 
     ''' <summary>
-    ''' Each tick: bot 0 records the player's drive while REC is set, and follows its line with
-    ''' every driver while PLAY is set.
+    ''' Each tick: bot 0 records the player's drive while REC is set.
     ''' </summary>
     Public Sub watchBot()
         If BOTS.Count = 0 Then Exit Sub
         If BOTS(0).REC Then BOTS(0).recordPath()
-        If BOTS(0).PLAY AndAlso BOTS(0).REC_POS.Count > 0 Then
-            BOTS(0).resetPoints()
-            For i As Integer = 0 To BOTS(0).DRIVERS.Count - 1
-                BOTS(0).playPath(i)
-                BOTS(0).PlayRecordingNow(i)
-            Next
-        End If
     End Sub
 
 End Module

@@ -725,7 +725,7 @@ Module RRR_FileData
                 Dim newPos As Vector3 = readPosFromMemory(ID, i)
                 Dim distTemp As Single = newPos.DistanceTo(prevPos)
 
-                distance += distTemp
+                If i > 0 Then distance += distTemp
                 prevPos = newPos
             Next
         End If

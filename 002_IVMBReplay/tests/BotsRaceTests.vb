@@ -63,6 +63,17 @@ Public Class BotsRaceTests
     End Sub
 
     <Fact>
+    Public Sub F9WithARaisedMaxDriversReadsEveryBotAndSpawnsUpToIt()
+        ' The start filled the per-driver lists for MAX_DRIVERS=3; F9 reads 12 and BOT_11.
+        Dim h = StartRace("MAX_DRIVERS=3", "MAX_DRIVERS=12", "BOT_3=INFERNUS", "BOT_3=INFERNUS" & vbLf & "BOT_11=BANSHEE")
+        Run(h, "2*wheel 1|13*click|wait 20")
+        Assert.Contains("Cannot create more vehicles. Set max drivers in ini.", h.Screen())
+        Dim b = Bots()
+        Assert.Equal(12, b.Length)
+        Assert.Equal(New Model("BANSHEE").Hash, b(11).Model.Hash)
+    End Sub
+
+    <Fact>
     Public Sub SpawningNeedsALoadedSlotAndAValidModel()
         Dim h = StartRace("BOT_0=SULTAN", "BOT_0=NOCAR", "DEFAULT_MODEL=PLAYER", "DEFAULT_MODEL=NOCAR")
         Run(h, "wheel 1|click|slot 2|wait 1|click|wait 1")

@@ -48,7 +48,7 @@ Public Class SlotTests
         Marshal.Copy(New IntPtr(Cell(1, 4)), mem, 0, mem.Length)
         Assert.Equal(file.Take(11488), mem)
         Assert.Equal({11488, 1}, {Cell(1, 8), Cell(1, 12)})
-        Assert.Contains("Track has length of : 1.4773", host.Output)
+        Assert.Contains("Track has length of : 1.0739", host.Output)
         Assert.Contains("Track has 17 slow curves.", host.Output)
         Dim ptr = Cell(1, 4)
         IO.File.Copy(Game.InstallFolder & "/scripts/mbreplay/recordings/carrec001.rrr", Game.InstallFolder & "/scripts/mbreplay/recordings/carrec002.rrr")
