@@ -231,7 +231,7 @@ Public Class BVeh
 
     ''' <summary>
     ''' Together with REC_RXYZ and REC_TXYZ, these are filled only by recordPath. exportRecord reads
-    ''' them at every REC_POS index, so they must be as long as REC_POS when a replay file is built.
+    ''' them at every REC_TIME index, so they must be as long as REC_TIME when a replay file is built.
     ''' </summary>
     Public REC_VELOCITY As New Collection(Of Vector3)
     Public REC_TIME As New Collection(Of Integer)
@@ -673,6 +673,9 @@ Public Class BVeh
         End If
 
         Dim Driver As GTA.Vehicle = getVehicle(ID)
+        If (Driver Is Nothing) Then
+            Return
+        End If
 
         Dim MEMORY_ADDRESS_VEHICLE = MemBiter.Functions.GetInt(4948, DRIVERS_ADD.Item(ID))
 
@@ -1521,84 +1524,87 @@ Public Class BVeh
 
         If (REC_POS.Count > 0) Then
             IS_EXPORTING = True
-            Dim i As Integer = 0
-            While (i < REC_POS.Count)
-                LOG_EXPORT += REC_POS.Item(i).X & " " & REC_POS.Item(i).Y & " " & REC_POS.Item(i).Z & " " & REC_HEAD.Item(i) & " " & REC_SPEED.Item(i) & " " & REC_PEDALS.Item(i).Break & " " & REC_PEDALS.Item(i).Gas & vbNewLine
-                i += 1
-            End While
-
-            File.Delete(GTA.Game.InstallFolder & "\scripts\" & filePath)
-            File.WriteAllText(GTA.Game.InstallFolder & "\scripts\" & filePath, LOG_EXPORT)
-
-            GTA.Game.Console.Print("SUCCESSFULLY EXPORTED " & CarrecInOut.record.Count)
-
-
-            Dim x = 0
-            Dim rec As CarrecInOut.CarRec
-            ' The replay list is built only when it is empty, so a later export writes the list
-            ' built first.
-            If (CarrecInOut.record.Count = 0) Then
-
-                While (x < REC_POS.Count)
-                    Dim converter As ExtraMenu.HashContainer
-                    converter.Int32 = REC_TIME(x)
-                    rec.Time = converter.UInt32
-                    GTA.Game.Console.Print("AT : " & x)
-                    GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).X * 16383.5), 0))
-                    GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).Y * 16383.5), 0))
-                    GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).Z * 16383.5), 0))
-
-                    ' Velocity components are 0 or 3.99, set in recordPath. 3.99 × 16383.5 is
-                    ' about 65370, below 65535, while 4 would give 65534.
-                    rec.velocityX = REC_VELOCITY.Item(x).X * 16383.5
-                    rec.velocityY = REC_VELOCITY.Item(x).Y * 16383.5
-                    rec.velocityZ = REC_VELOCITY.Item(x).Z * 16383.5
-                    GTA.Game.Console.Print("VEL GOOD 2")
-                    GTA.Game.Console.Print(Math.Floor(REC_RXYZ.Item(x).X * 127.0F))
-                    GTA.Game.Console.Print(REC_RXYZ.Item(x).Y * 127.0F)
-                    GTA.Game.Console.Print(REC_RXYZ.Item(x).Z * 127.0F)
-                    ' Orientation components are scaled by 127 and floored: 1 gives 127, 0.5 gives
-                    ' 63, and -1 gives -127.
-                    rec.XYZRightX = Math.Floor(REC_RXYZ.Item(x).X * 127.0F)
-                    rec.XYZRightY = Math.Floor(REC_RXYZ.Item(x).Y * 127.0F)
-                    rec.XYZRightZ = Math.Floor(REC_RXYZ.Item(x).Z * 127.0F)
-                    GTA.Game.Console.Print("R GOOD")
-                    rec.XYZTopX = Math.Floor(REC_TXYZ.Item(x).X * 127.0F)
-                    rec.XYZTopY = Math.Floor(REC_TXYZ.Item(x).Y * 127.0F)
-                    rec.XYZTopZ = Math.Floor(REC_TXYZ.Item(x).Z * 127.0F)
-                    GTA.Game.Console.Print("T GOOD")
-                    ' Example: steering 0.5 becomes 0.5 / 10 × 127 = 6.35.
-                    rec.SteeringAngle = (REC_STEER.Item(x) / 10 * 127.0F)
-                    GTA.Game.Console.Print("STEER GOOD")
-
-                    ' Pedals are scaled by 100 and capped at 254: 1.0 gives 100, and 3.0 gives
-                    ' 254.
-                    Dim NewGas = CInt(REC_PEDALS.Item(x).Gas * 100.0)
-
-                    If (NewGas > 254) Then
-                        NewGas = 254
-
-                    End If
-                    Dim NewBreak = CInt(REC_PEDALS.Item(x).Break * 100.0)
-                    If (NewBreak > 254) Then
-                        NewBreak = 254
-
-                    End If
-                    rec.GasPedalPower = NewGas
-                    rec.BreakPedalPower = NewBreak
-                    rec.Handbrake = REC_PEDALS.Item(x).HandBreak
-
-
-                    rec.PositionX = CSng(REC_POS.Item(x).X)
-                    rec.PositionY = CSng(REC_POS.Item(x).Y)
-                    rec.PositionZ = CSng(REC_POS.Item(x).Z)
-                    CarrecInOut.record.Add(rec)
-                    x += 1
+            Try
+                Dim i As Integer = 0
+                While (i < REC_POS.Count)
+                    LOG_EXPORT += REC_POS.Item(i).X & " " & REC_POS.Item(i).Y & " " & REC_POS.Item(i).Z & " " & REC_HEAD.Item(i) & " " & REC_SPEED.Item(i) & " " & REC_PEDALS.Item(i).Break & " " & REC_PEDALS.Item(i).Gas & vbNewLine
+                    i += 1
                 End While
 
-            End If
-            CarrecInOut.writeRRR("")
-            IS_EXPORTING = False
+                File.Delete(GTA.Game.InstallFolder & "\scripts\" & filePath)
+                File.WriteAllText(GTA.Game.InstallFolder & "\scripts\" & filePath, LOG_EXPORT)
+
+                GTA.Game.Console.Print("SUCCESSFULLY EXPORTED " & CarrecInOut.record.Count)
+
+
+                Dim x = 0
+                Dim rec As CarrecInOut.CarRec
+                ' The replay list is built only when it is empty, so a later export writes the list
+                ' built first. Only points with a recorded time go in: an imported text has none.
+                If (CarrecInOut.record.Count = 0) Then
+
+                    While (x < REC_TIME.Count)
+                        Dim converter As ExtraMenu.HashContainer
+                        converter.Int32 = REC_TIME(x)
+                        rec.Time = converter.UInt32
+                        GTA.Game.Console.Print("AT : " & x)
+                        GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).X * 16383.5), 0))
+                        GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).Y * 16383.5), 0))
+                        GTA.Game.Console.Print(UShort.TryParse(Math.Floor(REC_VELOCITY.Item(x).Z * 16383.5), 0))
+
+                        ' Velocity components are 0 or 3.99, set in recordPath. 3.99 × 16383.5 is
+                        ' about 65370, below 65535, while 4 would give 65534.
+                        rec.velocityX = REC_VELOCITY.Item(x).X * 16383.5
+                        rec.velocityY = REC_VELOCITY.Item(x).Y * 16383.5
+                        rec.velocityZ = REC_VELOCITY.Item(x).Z * 16383.5
+                        GTA.Game.Console.Print("VEL GOOD 2")
+                        GTA.Game.Console.Print(Math.Floor(REC_RXYZ.Item(x).X * 127.0F))
+                        GTA.Game.Console.Print(REC_RXYZ.Item(x).Y * 127.0F)
+                        GTA.Game.Console.Print(REC_RXYZ.Item(x).Z * 127.0F)
+                        ' Orientation components are scaled by 127 and floored: 1 gives 127, 0.5 gives
+                        ' 63, and -1 gives -127.
+                        rec.XYZRightX = Math.Floor(REC_RXYZ.Item(x).X * 127.0F)
+                        rec.XYZRightY = Math.Floor(REC_RXYZ.Item(x).Y * 127.0F)
+                        rec.XYZRightZ = Math.Floor(REC_RXYZ.Item(x).Z * 127.0F)
+                        GTA.Game.Console.Print("R GOOD")
+                        rec.XYZTopX = Math.Floor(REC_TXYZ.Item(x).X * 127.0F)
+                        rec.XYZTopY = Math.Floor(REC_TXYZ.Item(x).Y * 127.0F)
+                        rec.XYZTopZ = Math.Floor(REC_TXYZ.Item(x).Z * 127.0F)
+                        GTA.Game.Console.Print("T GOOD")
+                        ' Example: steering 0.5 becomes 0.5 / 10 × 127 = 6.35.
+                        rec.SteeringAngle = (REC_STEER.Item(x) / 10 * 127.0F)
+                        GTA.Game.Console.Print("STEER GOOD")
+
+                        ' Pedals are scaled by 100 and capped at 254: 1.0 gives 100, and 3.0 gives
+                        ' 254.
+                        Dim NewGas = CInt(REC_PEDALS.Item(x).Gas * 100.0)
+
+                        If (NewGas > 254) Then
+                            NewGas = 254
+
+                        End If
+                        Dim NewBreak = CInt(REC_PEDALS.Item(x).Break * 100.0)
+                        If (NewBreak > 254) Then
+                            NewBreak = 254
+
+                        End If
+                        rec.GasPedalPower = NewGas
+                        rec.BreakPedalPower = NewBreak
+                        rec.Handbrake = REC_PEDALS.Item(x).HandBreak
+
+
+                        rec.PositionX = CSng(REC_POS.Item(x).X)
+                        rec.PositionY = CSng(REC_POS.Item(x).Y)
+                        rec.PositionZ = CSng(REC_POS.Item(x).Z)
+                        CarrecInOut.record.Add(rec)
+                        x += 1
+                    End While
+
+                End If
+                CarrecInOut.writeRRR("")
+            Finally
+                IS_EXPORTING = False
+            End Try
         End If
 
     End Sub

@@ -75,12 +75,18 @@ Public Class CHandlingData
         Dim allHandlingData As Array = System.Enum.GetValues(GetType(CHandlingData.CVehicleInfo))
         Dim HandlingDataFromIDPtr As Integer = Functions.getAddressOfArray(srcHandlingID)
         Dim HandlingDataToIDPtr As Integer = Functions.getAddressOfArray(destHandlingID)
+        ' Every CVehicleInfo field is copied as its 4 bytes from the source entry to the
+        ' destination entry.
+        For Each field As CVehicleInfo In allHandlingData
+            Functions.SetInt(field, HandlingDataToIDPtr, Functions.GetInt(field, HandlingDataFromIDPtr))
+        Next
         ' The model that gets changed comes from the local player's current vehicle, not from
-        ' either handling ID.
+        ' either handling ID; on foot there is none.
+        If Not GTA.Game.Exists(GTA.Game.LocalPlayer.Character.CurrentVehicle) Then Return
         Dim vehicle As GTA.base.iAddressableObject = GTA.Game.LocalPlayer.Character.CurrentVehicle
         Dim vehModel As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, vehicle.MemoryAddress)
         Dim actualHandlingID As Integer = CModelInfo.readModelInfoInt(vehModel, CModelInfo.ModelOffsets.HandlingIndex)
-        ' Only the model's HandlingIndex changes here. No CVehicleInfo field values are written.
+        ' The model's HandlingIndex is pointed at the source entry.
         CModelInfo.writeModelInfoInt(vehModel, CModelInfo.ModelOffsets.HandlingIndex, srcHandlingID)
 
     End Sub

@@ -114,6 +114,7 @@ Public Class CarrecInOut
 
 
             Next
+            Return True
         Catch ex As Exception
             Game.Console.Print("error: " + ex.Message)
 
@@ -417,7 +418,7 @@ Public Class CarrecInOut
             If (L_REC <> VL) Then
                 Game.LocalPlayer.Character.CurrentVehicle.Position = New Vector3(record.Item(VL).PositionX, record.Item(VL).PositionY, record.Item(VL).PositionZ)
                 L_REC = VL
-                Game.LocalPlayer.Character.CurrentVehicle.Speed = record.Item(VL).velocityX
+                Game.LocalPlayer.Character.CurrentVehicle.Speed = CSng(record.Item(VL).velocityX / 16383.5)
             End If
 
 

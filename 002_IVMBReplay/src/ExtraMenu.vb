@@ -304,6 +304,8 @@ Module ExtraMenu
         Dim value2 As String = ""
 
         Dim tSt = getStruct(SELECTED_STRUCT_EDIT)
+        ' 0 means no entry to edit, e.g. no bot car and the player on foot.
+        If tSt = 0 Then Exit Sub
 
         If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Flt Then
             value2 = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
@@ -478,9 +480,12 @@ Module ExtraMenu
                 DrawHUD.showInfo("Timecycle set to " & GTAMenu.MENU_ITEMS(GTAMenu.GTA_MENU_ITEM).Trim(), False, 5000)
                 GTA.Native.Function.Call("SET_TIMECYCLE_MODIFIER", GTAMenu.MENU_ITEMS(GTAMenu.GTA_MENU_ITEM).Trim())
 
-                ' Stored as a byte offset for getStruct(0); row 3 with offset 2 gives 5 * 188 =
-                ' 940.
-                SELECTED_TIMECYC_ID = (GTAMenu.GTA_MENU_ITEM + MENU_OFFSET) * 188
+                ' Stored as a byte offset for getStruct(0): the table entry whose hash is the row's
+                ' name, so entry 5 gives 5 * 188 = 940 whatever unnamed entries come before it.
+                Dim tableStart As Integer = getStruct(0) - SELECTED_TIMECYC_ID
+                For entry = 0 To 250
+                    If GetInt(entry * 188, tableStart) = Game.GenerateHash(GTAMenu.MENU_ITEMS(GTAMenu.GTA_MENU_ITEM).Trim()) Then SELECTED_TIMECYC_ID = entry * 188 : Exit For
+                Next
 
             End If
         Else

@@ -44,7 +44,7 @@ Module Files
         Dim a As Integer
         ' The eight visible rows show entries starting at MENU_OFFSET, and unused rows show "##".
         For a = 0 To 7
-            If MENU_ITEM_FULL.Length > a Then
+            If MENU_ITEM_FULL.Length > a + MENU_OFFSET Then
                 MENU_ITEMS(a) = MENU_ITEM_FULL(a + MENU_OFFSET)
             Else
                 MENU_ITEMS(a) = "##"

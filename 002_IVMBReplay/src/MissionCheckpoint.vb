@@ -70,7 +70,7 @@ Public Class MissionCheckpoint
                 Handle = Nothing
                 If DrawType = 1 Then
                     If Handle = 0 Then
-                        Handle = GTA.Native.Function.Call(Of Integer)("DRAW_CHECKPOINT_WITH_ALPHA", Position.X, Position.Y, Position.Z, Radius, CheckColor.R, CheckColor.G, CheckColor.B, CheckColor.A)
+                        Handle = GTA.Native.Function.Call(Of Integer)("DRAW_CHECKPOINT_WITH_ALPHA", Value.X, Value.Y, Value.Z, Radius, CheckColor.R, CheckColor.G, CheckColor.B, CheckColor.A)
                     End If
                 Else
                     If Handle = 0 Then
@@ -93,7 +93,7 @@ Public Class MissionCheckpoint
                 Handle = Nothing
                 If DrawType = 1 Then
                     If Handle = 0 Then
-                        Handle = GTA.Native.Function.Call(Of Integer)("DRAW_CHECKPOINT_WITH_ALPHA", Position.X, Position.Y, Position.Z, Radius, CheckColor.R, CheckColor.G, CheckColor.B, CheckColor.A)
+                        Handle = GTA.Native.Function.Call(Of Integer)("DRAW_CHECKPOINT_WITH_ALPHA", Position.X, Position.Y, Position.Z, Radius, Value.R, Value.G, Value.B, Value.A)
                     End If
                 Else
                     If Handle = 0 Then
@@ -201,9 +201,10 @@ Public Class MissionCheckpoint
         DrawType = Type
 
         DrawPosition = CheckPointPosition
+        Radius = Size
+        CheckColor = Color
 
         CreateCheck(DrawPosition, PointTo, Size, Color, Type)
-        Radius = Size
         Initialized = True
     End Sub
 

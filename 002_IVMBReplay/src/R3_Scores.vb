@@ -59,8 +59,8 @@ Module R3_Scores
                 RRR_FileData.TXT_DISPLAIMER_LINES.Add("~n~")
                 RRR_FileData.TXT_DISPLAIMER_LINES.Add("~w~Vehicle: " & "~g~" & s.Car & " | " & s.HP & " HP")
 
-                ' ScoreDate is taken as a tick count of 100-nanosecond units.
-                Dim tDate As Date = New Date(s.ScoreDate)
+                ' ScoreDate holds the seconds since 1 January 1970 (UTC) at which the result was set.
+                Dim tDate As Date = New Date(1970, 1, 1).AddSeconds(s.ScoreDate)
 
 
                 RRR_FileData.TXT_DISPLAIMER_LINES.Add("~w~Name: " & s.DriverName)

@@ -83,9 +83,8 @@ Module RRRBot
             BOT_TIMER.Clear()
             BOT_STATE.Clear()
             BOT_CURRENT_PT.Clear()
-            ' BOT_AI is a module-level list shared by every ExtendedRRR. Clearing one instance
-            ' empties it and resets RRR_CreateAndReload.is_Mixed_Rec for all of them.
-            BOT_AI.Clear()
+            ' RRR_CreateAndReload.is_Mixed_Rec is shared, so clearing one instance resets it for
+            ' all of them. BOT_AI, also shared, is emptied by the module's clear only.
             BOT_SHOULD_RLD.Clear()
             BOT_MAX_SPEED.Clear()
             BOT_CURRENT_POS.Clear()
@@ -110,8 +109,8 @@ Module RRRBot
         End Sub
         ''' <summary>
         ''' 0 To MAX_DRIVERS is inclusive, so each list gets MAX_DRIVERS + 1 entries. The lists are
-        ''' parallel and indexed by the same driver number. Each call also appends to the shared
-        ''' BOT_AI list.
+        ''' parallel and indexed by the same driver number. The shared BOT_AI list is only grown to
+        ''' that length, so the running bots keep their flags.
         ''' </summary>
         Public Sub loadDriverSlots()
             clear()
@@ -119,7 +118,7 @@ Module RRRBot
                 BOT_TIMER.Add(0)
                 BOT_STATE.Add(BotState.Dead)
                 BOT_CURRENT_PT.Add(0)
-                BOT_AI.Add(False)
+                If BOT_AI.Count <= x Then BOT_AI.Add(False)
                 BOT_SHOULD_RLD.Add(False)
                 BOT_MAX_SPEED.Add(100)
                 BOT_CURRENT_POS.Add(New GTA.Vector3(0, 0, 0))
@@ -203,8 +202,8 @@ Module RRRBot
                     End If
                 Next
 NextBot:
-                x += 1
             End If
+            x += 1
         Next
     End Sub
     Public Enum BotThoughts
@@ -552,6 +551,7 @@ NextBot:
             val.CREATED_BOTS = 0
             x += 1
         Next
+        BOT_AI.Clear()
         NEW_RRR_LIST.Clear()
     End Sub
     Function getBotRecord(ByVal BotID As Integer) As ExtendedRRR

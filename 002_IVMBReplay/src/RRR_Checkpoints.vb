@@ -321,6 +321,7 @@ Module RRR_Checkpoints
                                                 recordedScores.Items(idx).DriverName = RRR_Common.BOT_NAMES(idx2)
                                                 recordedScores.Items(idx).Car = CHandlingData.getVehicleName(RRRBot.REC_CAR2(idx2))
                                                 recordedScores.Items(idx).Track = RRR_Common.PATH_FILE(RRR_Common.BOT_RRR_ID(idx2))
+                                                recordedScores.Items(idx).ScoreDate = CInt((Date.UtcNow - New Date(1970, 1, 1)).TotalSeconds)
 
                                                 DrawHUD.showInfo("Best time updated for " & RRR_Common.BOT_NAMES(idx2), False, 5000)
 
@@ -388,6 +389,7 @@ Module RRR_Checkpoints
                                             recordedScores.Items(0).DriverName = "PLAYER"
                                             recordedScores.Items(0).Car = CHandlingData.getVehicleName(Game.LocalPlayer.Character.CurrentVehicle)
                                             recordedScores.Items(0).Track = RRR_Common.PATH_FILE(RRR_Common.RRR_SLOT)
+                                            recordedScores.Items(0).ScoreDate = CInt((Date.UtcNow - New Date(1970, 1, 1)).TotalSeconds)
                                             Game.Console.Print("Best time updated for player")
 
                                             Exit For
@@ -614,7 +616,7 @@ Module RRR_Checkpoints
                         If idx <> RRR_Common.BOT_CHECKPOINT_PT(ID) Then
 
                             RRR_Common.BOT_CHECKPOINT_PT(ID) = idx
-                            RRR_Common.SCORE_LIST(ID) += 1
+                            RRR_Common.SCORE_LIST(ID + 1) += 1
                             Return True
                         End If
                     Else

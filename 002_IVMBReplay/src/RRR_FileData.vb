@@ -521,7 +521,7 @@ Module RRR_FileData
         ' Copying values from one array to the other
         ' This is basically a format conversion
 
-        Dim VR(record.Count) As VehicleRecordingEx
+        Dim VR(record.Count - 1) As VehicleRecordingEx
 
         Idx = 0
 

@@ -521,7 +521,7 @@ Public Class RecToMemory
                 DrawHUD.showInfo("Selected bot " & RRR_Common.CURRENT_BOT, False, 5000)
                 If Game.Exists(RRR_Common.WEB_CAM) Then
                     If Not RRR_Common.WEB_CAM.isActive Then
-                    Else
+                    ElseIf RRRBot.REC_CAR2.Count > RRR_Common.CURRENT_BOT Then
                         RRR_Common.IS_POINTED = True
                         Native.Function.Call("POINT_CAM_AT_VEHICLE", RRR_Common.WEB_CAM, RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT))
                         RRR_Cam.CAM_POINTED_ENTITY = RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT)
@@ -531,7 +531,7 @@ Public Class RecToMemory
                 If RRR_Common.CURRENT_BOT + 1 < RRRBot.REC_CAR2.Count Then RRR_Common.CURRENT_BOT += 1
                 DrawHUD.showInfo("Selected bot " & RRR_Common.CURRENT_BOT, False, 5000)
                 If Game.Exists(RRR_Common.WEB_CAM) Then
-                    If RRR_Common.WEB_CAM.isActive = True Then
+                    If RRR_Common.WEB_CAM.isActive = True And RRRBot.REC_CAR2.Count > RRR_Common.CURRENT_BOT Then
 
                         RRR_Common.IS_POINTED = True
                         Native.Function.Call("POINT_CAM_AT_VEHICLE", RRR_Common.WEB_CAM, RRRBot.REC_CAR2.Item(RRR_Common.CURRENT_BOT))
@@ -580,8 +580,8 @@ Public Class RecToMemory
                 RRR_Common.BOT_MAX_SPEED.Item(1) = 1.0F
                 RRR_Common.BOT_MAX_SPEED.Item(2) = 1.0F
                 Dim vbv As GTA.base.iAddressableObject = Game.LocalPlayer.Character.CurrentVehicle
-                ' Prints the player vehicle's memory address in hex.
-                Game.Console.Print(Hex(vbv.MemoryAddress()))
+                ' Prints the player vehicle's memory address in hex; on foot there is none.
+                If vbv IsNot Nothing Then Game.Console.Print(Hex(vbv.MemoryAddress()))
                 If RRRBot.REC_CAR2.Count > RRR_Common.CURRENT_BOT Then
                     If Game.isKeyPressed(Keys.LControlKey) Then
                         If Game.Exists(RRR_Common.WEB_CAM) Then

@@ -26,9 +26,9 @@ Public Class ScriptInfo
         If args.Count = 1 Then
             If IsNumeric(args(0)) Then
                 Dim n As Integer = Integer.Parse(args(0))
-                ' The index must be between 0 and Length - 1. Zeroing both timers makes the chosen
-                ' tip due on the next idle tick.
-                If n < helpStrings.Length And n >= 0 Then
+                ' The index must be between 0 and Length - 1 of a loaded tips file. Zeroing both
+                ' timers makes the chosen tip due on the next idle tick.
+                If IS_HELP_LOADED AndAlso n < helpStrings.Length And n >= 0 Then
                     CURRENT_HELP = n
                     HELP_LAST_TIME = 0
                     LAST_TIME_USER_INPUT = 0

@@ -147,6 +147,9 @@ Public Class BotsRaceTests
         Run(h, "click|wait 1")
         Assert.Contains("PLAYER | SULTAN | ~y~00:00:03", h.Screen())
         Assert.Contains("Roman | ADMIRAL | ~y~00:00:20", h.Screen())
+        ' A result keeps the day it was set.
+        Run(h, "click|wait 1")
+        Assert.Contains("Date: ~g~" & Date.UtcNow.ToString("MM/dd/yyyy", Globalization.CultureInfo.InvariantCulture), h.Screen())
         Run(h, "key OemMinus|wheel 1|click|wait 1")
         Assert.Contains("Niko | SULTAN", h.Screen())
         Assert.DoesNotContain("Roman", h.Screen())

@@ -70,6 +70,9 @@ Public Class CameraPauseEditorTests
             Assert.InRange(cam.Position.Z, 23.0F, 26.5F)
         Next
         Assert.True(Near(spots(1), spots(3)) And Not Near(spots(1), spots(2)))
+        ' No bot to point the camera at.
+        host.Line("key Oemcomma") : host.Line("key OemPeriod")
+        Assert.DoesNotContain("Error in", host.Output)
         host.Line("key F6")
         Assert.False(Game.CurrentCamera.isActive)
         Assert.True(Game.LocalPlayer.CanControlCharacter And Game.LocalPlayer.Character.Visible)
@@ -149,6 +152,10 @@ Public Class CameraPauseEditorTests
         ' Back in Set timecycle the whole table is listed again, first row first.
         host.Line("key Oemplus")
         Assert.True(Shows(host, "text 0.055 0.25 sepia"))
+        ' With entry 1 unnamed, row 1 is NightVision and the editor opens entry 2.
+        Runtime.InteropServices.Marshal.WriteInt32(New IntPtr(farClip - 8 - GameProcess.Image.TimecycleEntry), 12345)
+        host.Line("key OemMinus") : host.Line("key Oemplus") : host.Line("wheel 1") : Click(host) : host.Line("key OemMinus")
+        Assert.True(Shows(host, "text 0.055 0.2 NightVision"))
     End Sub
 
     <Fact>
@@ -167,5 +174,13 @@ Public Class CameraPauseEditorTests
         Assert.True(Shows(host, "text 0.055 0.2 SULTAN"))
         Assert.Equal(sultan + 100, mass(1))
         Assert.Equal(admiral - 100, mass(0))
+    End Sub
+
+    <Fact>
+    Public Sub HandlingEditorOnFootWithoutBotsEditsNothing()
+        Dim host = Start(0)
+        Game.LocalPlayer.Character.Position = Game.LocalPlayer.Character.CurrentVehicle.Position + New Vector3(4, 0, 0)
+        Menu(host, "Extras") : Click(host) : host.Line("hold LShiftKey") : host.Line("wheel 1") : host.Line("release LShiftKey")
+        Assert.DoesNotContain("Error in", host.Output)
     End Sub
 End Class

@@ -120,6 +120,10 @@ Public Class MenuTests
         Assert.EndsWith("Current info id is : 8" & Environment.NewLine, host.Output)
         Lines(host, "key PageDown", "wait 1")
         Assert.Contains("Press ~y~F1~w~ to open the menu", host.Screen())
+        ' Without the tips file a tip id is not taken.
+        File.Delete(GTA.Game.InstallFolder & "/scripts/replay_helper.dat")
+        Lines(host, "key PageDown", "info 3")
+        Assert.DoesNotContain("Error in console command info", host.Output)
     End Sub
 
     <Fact>

@@ -104,6 +104,16 @@ Public Class SlotTests
         host.Line("file 1")
         host.Line("wait 1")
         Assert.Contains("text 0.055 0.25 carrec001.rrr", host.Screen())
+        ' Scrolled down a list of ten, then narrowed to one file: the rows past it stay empty.
+        For i = 2 To 10
+            IO.File.Copy(Game.InstallFolder & "/scripts/mbreplay/recordings/carrec001.rrr", Game.InstallFolder & "/scripts/mbreplay/recordings/carrec0" & i.ToString("00") & ".rrr", True)
+        Next
+        host.Line("filter 0")
+        For i = 1 To 10 : host.Line("wheel 1") : Next
+        host.Line("filter 001")
+        host.Line("wait 1")
+        Assert.Contains("text 0.055 0.2 Files", host.Screen())
+        Assert.DoesNotContain("Error in", host.Output)
     End Sub
 
     <Fact>
@@ -185,5 +195,9 @@ Public Class SlotTests
         host.Line("key End")
         host.Line("key End")
         Assert.Matches("\d+\nDeleted\n0\n0\nCant delete\n0\n", host.Output.Replace(vbCr, ""))
+        ' On foot Z prints no address.
+        Game.LocalPlayer.Character.Position = Car().Position + New Vector3(4, 0, 0)
+        host.Line("key Z")
+        Assert.DoesNotContain("Error in", host.Output)
     End Sub
 End Class

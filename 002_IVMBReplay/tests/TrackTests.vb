@@ -93,6 +93,27 @@ Public Class TrackTests
     End Sub
 
     <Fact>
+    Public Sub ExportAfterAFilesImportWritesTheImportedPointsAndAFailedExportDoesNotBlockTheNext()
+        Dim h = StartWithTrack()
+        ' Recording on, carrec001 imported with its 001.txt from the Files menu, recording off.
+        Run(h, "key F10|file 1")
+        ToMain(h)
+        Run(h, "3*click|key F1|key F10")
+        File.WriteAllText(Recordings() & "001.txt", "kept")
+        Run(h, "key Home|hold Y|wait 1|release Y|wait 1")
+        ' The import keeps 330 of the file's 359 points (REC_DENSITY).
+        Dim exported = File.ReadAllLines(Recordings() & "001.txt")
+        Assert.Equal(330, exported.Length)
+        Assert.DoesNotContain("Error in", h.Output)
+        ' Without its folder the export fails; once the folder is back the next one writes.
+        Directory.Delete(Recordings(), True)
+        Run(h, "key Home|wait 1")
+        Directory.CreateDirectory(Recordings())
+        Run(h, "key Home|wait 1")
+        Assert.Equal(exported, File.ReadAllLines(Recordings() & "001.txt"))
+    End Sub
+
+    <Fact>
     Public Sub TrackCurvesMarkersAndBotNamesAreShown()
         Dim h = StartWithTrack()
         Run(h, "load 40 1|wait 1")

@@ -13,12 +13,17 @@ Namespace Global.MSScriptControl
         ''' </summary>
         <System.Runtime.InteropServices.DispId(1500)>
         Property Language As <System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)> String
+        ' State, SitehWnd, Timeout, AllowUI, UseSafeSubset (get and put), Modules, Error,
+        ' CodeObject, Procedures and _AboutBox.
+        Sub _VtblGap1_15()
         ''' <summary>
         ''' Object is passed as IDispatch, so it must be visible to COM. With AddMembers False,
         ''' scripts reach its members only through Name.
         ''' </summary>
         <System.Runtime.InteropServices.DispId(2500)>
         Sub AddObject(<System.Runtime.InteropServices.InAttribute(), System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)> ByVal Name As String, <System.Runtime.InteropServices.InAttribute(), System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.IDispatch)> ByVal [Object] As Object, <System.Runtime.InteropServices.InAttribute()> Optional ByVal AddMembers As Boolean = False)
+        ' Reset, AddCode and Eval.
+        Sub _VtblGap2_3()
         <System.Runtime.InteropServices.DispId(2002)>
         Sub ExecuteStatement(<System.Runtime.InteropServices.InAttribute(), System.Runtime.InteropServices.MarshalAsAttribute(System.Runtime.InteropServices.UnmanagedType.BStr)> ByVal Statement As String)
         ''' <summary>
