@@ -32,7 +32,7 @@ Public Class CModelInfo
 
     'Write to modelInfoArray
     Public Shared Sub writeModelInfoByte(ByVal modelID As Integer, ByVal mOffsets As ModelOffsets, ByVal value As Integer)
-        MemBiter.Functions.SetByte(mOffsets, MemBiter.Functions.GetInt(&H15F73B0 + modelID * 4, MemBiter.Functions.getBase2()), value)
+        MemBiter.Functions.setModelInfoByte(modelID, &H15F73B0, mOffsets, value)
     End Sub
     Public Shared Sub writeModelInfoInt(ByVal modelID As Integer, ByVal mOffsets As ModelOffsets, ByVal value As Integer)
         MemBiter.Functions.setModelInfoInt(modelID, &H15F73B0, mOffsets, value)

@@ -482,9 +482,10 @@ Module ExtraMenu
 
                 ' Stored as a byte offset for getStruct(0): the table entry whose hash is the row's
                 ' name, so entry 5 gives 5 * 188 = 940 whatever unnamed entries come before it.
+                Dim rowHash As Integer = Game.GenerateHash(GTAMenu.MENU_ITEMS(GTAMenu.GTA_MENU_ITEM).Trim())
                 Dim tableStart As Integer = getStruct(0) - SELECTED_TIMECYC_ID
                 For entry = 0 To 250
-                    If GetInt(entry * 188, tableStart) = Game.GenerateHash(GTAMenu.MENU_ITEMS(GTAMenu.GTA_MENU_ITEM).Trim()) Then SELECTED_TIMECYC_ID = entry * 188 : Exit For
+                    If GetInt(entry * 188, tableStart) = rowHash Then SELECTED_TIMECYC_ID = entry * 188 : Exit For
                 Next
 
             End If

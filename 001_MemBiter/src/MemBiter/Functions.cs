@@ -375,5 +375,10 @@ namespace MemBiter
         {
             SetFloat(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
         }
+
+        public unsafe static void setModelInfoByte(int modelIndex, int arrayOffset, int offset, int value)
+        {
+            SetByte(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+        }
     }
 }
