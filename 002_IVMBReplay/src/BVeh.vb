@@ -563,7 +563,7 @@ Public Class BVeh
     ''' steering are not touched.
     ''' </summary>
     Public Sub deleteCurrent(ByVal ID As Integer)
-        If (REC_CURRENT(ID) >= REC_POS.Count) Then
+        If (REC_CURRENT(ID) >= REC_POS.Count Or REC_CURRENT(ID) < 0) Then
             Return
         End If
         REC_SPEED.RemoveAt(REC_CURRENT(ID))
@@ -642,11 +642,12 @@ Public Class BVeh
                 If (plierCURR >= REC_POS.Count) Then
                     plierCURR = 10
                 End If
-                ' At the end of the recording the driver wraps to point 10.
+                ' At the end of the recording the driver wraps to point 10, or to point 0 when the
+                ' recording has no point 10.
                 If (REC_CURRENT(id) + 1 < REC_POS.Count) Then
                     REC_CURRENT(id) += 1
                 Else
-                    REC_CURRENT(id) = 10
+                    REC_CURRENT(id) = If(REC_POS.Count > 10, 10, 0)
                 End If
                 LAST_SPEED(id) = REC_SPEED(REC_CURRENT(id)) / 3.6
 
@@ -1335,7 +1336,7 @@ Public Class BVeh
             If (targetOffset.Y < 15 And targetOffset.Y > -15 And (targetOffset.X < 30 And targetOffset.X > -30) And DRIVERS(ID).Position.DistanceTo(TARGETPOS(ID)) < 80) Then
                 If (REC_CURRENT(ID) + 1 < REC_POS.Count) Then
                     REC_CURRENT(ID) += 1
-                ElseIf (REC_POS(4).DistanceTo(REC_POS(REC_CURRENT(ID))) < 100 AndAlso REC_POS.Count > 0) Then
+                ElseIf (REC_POS.Count > 4 AndAlso REC_POS(4).DistanceTo(REC_POS(REC_CURRENT(ID))) < 100) Then
                     ' At the end of the recording a lap counts only if point 4 is within 100 units
                     ' of the last point. The driver then restarts at point 4.
                     REC_CURRENT(ID) = 4

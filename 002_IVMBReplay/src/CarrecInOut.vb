@@ -174,8 +174,8 @@ Public Class CarrecInOut
 
         Dim oldTime As UInteger = 0
         ' Reads whole frames only. writeRRR adds one trailing byte, so a 2-frame file is 65 bytes
-        ' and frames at 0 and 32 are read.
-        While rPos < B.Length - 32
+        ' and frames at 0 and 32 are read, as they are from a 64-byte file without that byte.
+        While rPos <= B.Length - 32
 
             Dim vRec As Vector3 = New Vector3()
             Dim RealRec As CarRecReal = New CarRecReal()

@@ -111,16 +111,17 @@ Module Common
 
         Public Shared Property BlipHandles As New Collection(Of GTA.Blip)
         Public Shared Property BlipNames As New Collection(Of String)
+        Private Shared UnnamedCount As Integer = 0
 
         Public Shared Sub Add(ByVal BliptoAdd As Blip, Optional ByVal BlipName As String = "")
             BlipHandles.Add(BliptoAdd)
             If Not BlipName = "" Then
                 BlipNames.Add(BlipName)
             Else
-                ' The default name uses the count after the add, so the first unnamed blip is
-                ' "blip1". After a removal the count drops and a later name can repeat: add two
-                ' unnamed (blip1, blip2), remove blip1, and the next unnamed one is also blip2.
-                BlipNames.Add("blip" & BlipHandles.Count)
+                ' The default name counts every unnamed blip added, so the first is "blip1" and a
+                ' name is not given again after a removal.
+                UnnamedCount += 1
+                BlipNames.Add("blip" & UnnamedCount)
             End If
         End Sub
 

@@ -214,6 +214,7 @@ Public Class MissionCheckpoint
     ''' </summary>
     Public Sub Delete()
         If Handle Then GTA.Native.Function.Call("DELETE_CHECKPOINT", Handle)
+        Handle = Nothing
         If Initialized Then
             If Handle Then GTA.Native.Function.Call("DELETE_CHECKPOINT", Handle)
             Initialized = False

@@ -246,7 +246,7 @@ Module R3_Scores
 
                 ' A missing key reads back as "" or 0, so a stale index still yields a blank
                 ' record.
-                GlobalScore.addScore(loadID, iniFile.GetValueString("NAME", "HIGH_SCORE_" & s, ""), iniFile.GetValueInteger("DATE", "HIGH_SCORE_" & s, 0), iniFile.GetValueInteger("BEST", "HIGH_SCORE_" & s, 0), iniFile.GetValueString("CAR", "HIGH_SCORE_" & s, 0), iniFile.GetValueInteger("TRACK", "HIGH_SCORE_" & s, 0), iniFile.GetValueInteger("HP", "HIGH_SCORE_" & s, 0))
+                GlobalScore.addScore(loadID, iniFile.GetValueString("NAME", "HIGH_SCORE_" & s, ""), iniFile.GetValueInteger("DATE", "HIGH_SCORE_" & s, 0), iniFile.GetValueInteger("BEST", "HIGH_SCORE_" & s, 0), iniFile.GetValueString("CAR", "HIGH_SCORE_" & s, 0), iniFile.GetValueInteger("TRACK", "HIGH_SCORE_" & s, 0), iniFile.GetValueFloat("HP", "HIGH_SCORE_" & s, 0))
                 loadID += 1
             Next
 

@@ -136,15 +136,15 @@ Module RRR_Cam
     End Sub
 
     ''' <summary>
-    ''' Console command taking one numeric index into CAM_PATH_POSITIONS. It lifts the camera 10
+    ''' Console command taking one whole-number index into CAM_PATH_POSITIONS. It lifts the camera 10
     ''' units above that point and aims it at the point 10 records later. Nothing happens if that
     ''' later record is past the total count.
     ''' </summary>
     Sub warpCamToNextCurve(ByVal e As GTA.ParameterCollection)
         If Game.Exists(WEB_CAM) Then
             If e.Count = 1 Then
-                If IsNumeric(e(0)) Then
-                    Dim startFrom As Integer = Integer.Parse(e(0))
+                Dim startFrom As Integer
+                If Integer.TryParse(e(0), startFrom) Then
                     If RRR_Common.CAM_PATH_POSITIONS.Count > startFrom And startFrom >= 0 Then
                         Dim tempCamPos As Vector3 = RRR_FileData.readPosFromMemory(RRR_Common.RRR_SLOT, (RRR_Common.CAM_PATH_POSITIONS(startFrom)))
                         Dim countTo As Integer = RRR_FileData.getTotalRecCount(RRR_Common.RRR_SLOT)

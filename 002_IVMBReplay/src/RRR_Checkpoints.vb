@@ -185,8 +185,8 @@ Module RRR_Checkpoints
         bH = backGround.DistanceTo(frontGround)
         aH = frontGround.DistanceTo(FRONT_p2)
 
-        db = getAngleBetweenAB(aA, bB, aB) * Rad2Deg
-        da = getAngleBetweenAB(bA, bH, aH) * Rad2Deg
+        db = getAngleBetweenAB(aA, aB, bB) * Rad2Deg
+        da = getAngleBetweenAB(bA, aH, bH) * Rad2Deg
 
 
         obj.Rotation = New Vector3(da * invert2, db * invert, obj.Rotation.Z)

@@ -398,12 +398,13 @@ Module RRR_CreateAndReload
     End Sub
 
     Public Sub teleportBot(ByVal e As GTA.ParameterCollection)
-        If IsNumeric(e(0)) Then
+        Dim point As Integer
+        If Int32.TryParse(e(0), point) Then
             If RRRBot.REC_CAR2.Count > 0 Then
                 ' The console parameter sets the current point for bot 0 only, in both
                 ' BOT_CURRENT_PT and REC_CURRENT.
-                BOT_CURRENT_PT(0) = Int32.Parse(e(0))
-                InterCom.BOTS(0).REC_CURRENT(0) = Int32.Parse(e(0))
+                BOT_CURRENT_PT(0) = point
+                InterCom.BOTS(0).REC_CURRENT(0) = point
                 updateVehicleRotationWithMatrix(RRRBot.REC_CAR2(0), BOT_RRR_ID(0))
             End If
 

@@ -32,21 +32,22 @@ Module RRR_FileData
     Public lastDisclaimer As String
     Public pPosStyle As Integer
     ''' <summary>
-    ''' e(0) is the recording file number and e(1) the slot, and both must be numeric. Returns False
-    ''' on any refusal, since each Return 0 converts to False, and True once the file is in memory.
+    ''' e(0) is the recording file number and e(1) the slot, 1 to 50, and both must be whole numbers.
+    ''' Returns False on any refusal, since each Return 0 converts to False, and True once the file
+    ''' is in memory.
     ''' </summary>
     Public Function loadRRRFromFile(ByVal e As ParameterCollection) As Boolean
 
         If e.Count < 2 Then
             Return False
         End If
-        If Not IsNumeric(e(0)) Or Not IsNumeric(e(1)) Then
+        Dim RRR, LoadedRRR, pos, status As Integer
+        If Not Integer.TryParse(e(0), RRR) Or Not Integer.TryParse(e(1), pos) Then
             Return False
         End If
-        Dim RRR, LoadedRRR, pos, status As Integer
-
-        pos = Integer.Parse(e(1))
-        RRR = Integer.Parse(e(0))
+        If pos < 1 Or pos > 50 Then
+            Return False
+        End If
 
         ' Each slot takes 16 bytes of the table at getBase2 + PoolPtr. Offset +4 holds the
         ' recording pointer, +8 its size in bytes and +C its status. For slot 3 the status sits at
@@ -146,9 +147,10 @@ Module RRR_FileData
                 WEB_CAM.Direction = pos2 - pos
                 If dir = 1 Then movePath += 1
                 If dir <> 1 Then
-                    ' Stepping back from point 0 wraps to the last point.
+                    ' Stepping back from point 0 wraps to the last view, from the point before
+                    ' the last toward the last.
                     If movePath - 1 < 0 Then
-                        movePath = TOT_COUNT - 1
+                        movePath = TOT_COUNT - 2
                     Else
                         movePath -= 1
                     End If

@@ -721,7 +721,7 @@ Public Class RecToMemory
             Case Keys.O
                 If Game.isKeyPressed(Keys.LControlKey) Then
                     If Not RRR_FileData.reloadDisclaimer("help\commands.txt") Then
-                        RRR_FileData.reloadDisclaimer("help\commands.txt")
+                        RRR_FileData.reloadDisclaimer("r3play_readme.txt")
                     End If
 
                 Else

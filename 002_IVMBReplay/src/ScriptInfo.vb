@@ -24,8 +24,8 @@ Public Class ScriptInfo
     Public Sub showHelpMessage(args As ParameterCollection)
         ' Any other argument count prints the current id.
         If args.Count = 1 Then
-            If IsNumeric(args(0)) Then
-                Dim n As Integer = Integer.Parse(args(0))
+            Dim n As Integer
+            If Integer.TryParse(args(0), n) Then
                 ' The index must be between 0 and Length - 1 of a loaded tips file. Zeroing both
                 ' timers makes the chosen tip due on the next idle tick.
                 If IS_HELP_LOADED AndAlso n < helpStrings.Length And n >= 0 Then
@@ -39,7 +39,6 @@ Public Class ScriptInfo
         End If
     End Sub
 
-    '*!!! usualy the last message does not show to prevent this just add the same message 2 times !!! * 
     Public Shared Sub init(Optional hfile As String = "replay_helper")
         IS_HELP_LOADED = False
         CURRENT_HELP = 0
@@ -66,7 +65,7 @@ Public Class ScriptInfo
         If Not IS_HELP_LOADED Then Exit Sub
 
         If HELP_LAST_TIME < getTimerA() Then
-            If CURRENT_HELP + 1 < helpStrings.Length Then
+            If CURRENT_HELP < helpStrings.Length Then
                 ' The next tip becomes due HINT_TIME ms later, and each tip is shown for 500 ms
                 ' less than that.
                 HELP_LAST_TIME = getTimerA() + HINT_TIME
