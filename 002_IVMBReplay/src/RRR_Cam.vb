@@ -136,9 +136,9 @@ Module RRR_Cam
     End Sub
 
     ''' <summary>
-    ''' Console command taking one whole-number index into CAM_PATH_POSITIONS. It lifts the camera 10
-    ''' units above that point and aims it at the point 10 records later. Nothing happens if that
-    ''' later record is past the total count.
+    ''' Console command taking one whole-number index into CAM_PATH_POSITIONS. It lifts the camera
+    ''' 10 units above that point and aims it at the point 10 records later. Nothing happens if
+    ''' that later record is past the total count.
     ''' </summary>
     Sub warpCamToNextCurve(ByVal e As GTA.ParameterCollection)
         If Game.Exists(WEB_CAM) Then

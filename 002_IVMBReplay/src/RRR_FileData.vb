@@ -32,9 +32,9 @@ Module RRR_FileData
     Public lastDisclaimer As String
     Public pPosStyle As Integer
     ''' <summary>
-    ''' e(0) is the recording file number and e(1) the slot, 1 to 50, and both must be whole numbers.
-    ''' Returns False on any refusal, since each Return 0 converts to False, and True once the file
-    ''' is in memory.
+    ''' e(0) is the recording file number and e(1) the slot, 1 to 50, and both must be whole
+    ''' numbers. Returns False on any refusal, since each Return 0 converts to False, and True once
+    ''' the file is in memory.
     ''' </summary>
     Public Function loadRRRFromFile(ByVal e As ParameterCollection) As Boolean
 
