@@ -12,7 +12,7 @@ public unsafe class FunctionsTests
     [Fact]
     public void ReadsAndWritesEachWidth()
     {
-        int a = (int)Module1.jg(64);
+        int a = (int)NativeLayer.Allocate(64);
         Assert.InRange(a, 1, int.MaxValue);
         Functions.SetInt(0, a, -5);
         Functions.SetFloat(4, (uint)a, 1.5f);
@@ -28,7 +28,7 @@ public unsafe class FunctionsTests
         Assert.Equal(60000, Functions.GetUInt16(10, (uint)a));
         Assert.Equal(4000000000U, Functions.GetUnsignedInt(12, a));
         Assert.Equal(0x0201, Functions.GetInt(16, a));
-        Module1.ji(a);
+        NativeLayer.Free(a);
     }
 
     [Fact]

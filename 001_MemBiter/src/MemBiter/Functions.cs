@@ -6,15 +6,15 @@ namespace MemBiter
         /// Fixed table of 50 four-byte slots (200 bytes), one per pointer ID; slot 0 value means
         /// free.
         /// </summary>
-        public static unsafe int* usedAddresses = (int*) MemBiter.Module1.jg(200U);
+        public static unsafe int* usedAddresses = (int*) MemBiter.NativeLayer.Allocate(200U);
 
-        public static unsafe sbyte* arrayX;
+        public static unsafe sbyte* recordingBuffer;
 
         public static int VehiclePoolOffset = 22812592;
 
         public static uint getBase()
         {
-            return MemBiter.Module1.jh();
+            return MemBiter.NativeLayer.GetImageBase();
         }
         /// <summary>
         /// Returns the slot address, not its contents: ID 3 gives base + 12. No bounds check
@@ -47,7 +47,7 @@ namespace MemBiter
         /// </summary>
         public unsafe static int checkNull(int ID)
         {
-            return *(int*)((int)(ID * 4) + (int)usedAddresses);
+            return *(int*)((ID * 4) + (int)usedAddresses);
         }
 
         public unsafe static sbyte releaseRRRPointer(int ID)
@@ -59,7 +59,7 @@ namespace MemBiter
 
             if (*(int*)((int)usedAddresses + (ID * 4)) != 0)
             {
-                MemBiter.Module1.ji(*(int*)((int)usedAddresses + (ID * 4)));
+                MemBiter.NativeLayer.Free(*(int*)((int)usedAddresses + (ID * 4)));
                 *(int*)((int)usedAddresses + (ID * 4)) = 0;
                 return 1;
             }
@@ -70,35 +70,34 @@ namespace MemBiter
         {
             // Only one recording buffer exists at a time; any earlier one is freed, so pointers
             // returned by earlier calls become invalid.
-            if (arrayX != null)
-                MemBiter.Module1.ji((void*)arrayX);
-            arrayX = (sbyte*)MemBiter.Module1.jg((uint)sizeArr);
+            if (recordingBuffer != null)
+                MemBiter.NativeLayer.Free(recordingBuffer);
+            recordingBuffer = (sbyte*)MemBiter.NativeLayer.Allocate((uint)sizeArr);
             int counter;
-            int sizeByte = 1;
             int counter2 = 0;
             // Buffer is zero-filled except that every 32nd byte after the first is 1: indices 32,
             // 64, 96 get 1 while index 0 stays 0, because counter2 starts at 0.
             for (counter = 0; counter < sizeArr; counter++)
             {
-                *(sbyte*)((int)arrayX + counter * sizeByte) = 0;
+                *(sbyte*)((int)recordingBuffer + counter) = 0;
                 if (counter2 == 32)
                 {
-                    *(sbyte*)((int)arrayX + counter * sizeByte) = 1;
+                    *(sbyte*)((int)recordingBuffer + counter) = 1;
                     counter2 = 0;
                 }
                 counter2 = counter2 + 1;
             }
-            return (int)arrayX;
+            return (int)recordingBuffer;
         }
 
         public unsafe static int getBase2()
         {
-            return MemBiter.Module1.GetModuleHandleW(0);
+            return MemBiter.NativeLayer.GetModuleHandleW(0);
         }
 
         public unsafe static void setPTFXTint(int ptfx, int r, int g, int b, int a)
         {
-            MemBiter.Module1.iw(3489415208U, ptfx, r, g, b, a);
+            MemBiter.NativeLayer.CallNative(3489415208U, ptfx, r, g, b, a);
         }
 
 
@@ -107,12 +106,12 @@ namespace MemBiter
         /// </summary>
         public static int[] GetListOfHandlesInPool(int PoolAddress)
         {
-            return MemBiter.Module1.gb((int)MemBiter.Module1.jh() + PoolAddress);
+            return MemBiter.NativeLayer.GetPoolHandles((int)MemBiter.NativeLayer.GetImageBase() + PoolAddress);
         }
 
         public static int[] GetBlipHandleList(int PoolAddress)
         {
-            return MemBiter.Module1.gj((int)MemBiter.Module1.jh() + PoolAddress);
+            return MemBiter.NativeLayer.GetPoolHandles((int)MemBiter.NativeLayer.GetImageBase() + PoolAddress);
         }
 
         /// <summary>
@@ -121,69 +120,69 @@ namespace MemBiter
         /// </summary>
         public static int[] GetWeaponHandleList(uint PoolAddress)
         {
-            return MemBiter.Module1.gk((int)(MemBiter.Module1.jh() + PoolAddress));
+            return MemBiter.NativeLayer.GetPoolHandles((int)(MemBiter.NativeLayer.GetImageBase() + PoolAddress));
         }
 
         public static int getBaseAddress()
         {
-            return (int)MemBiter.Module1.jh();
+            return (int)MemBiter.NativeLayer.GetImageBase();
         }
 
 
         /// <summary>
-        /// Each wrapper passes a fixed hash identifying the game function; the Module1 call chosen
-        /// matches the argument shape.
+        /// Each wrapper passes a fixed hash identifying the game function; the CallNative overload
+        /// chosen matches the argument shape.
         /// </summary>
         public unsafe static void attachPedToVehicle(int Ped, int Vehicle, int bone, int flagA, float x, float y, float z, float extra, int extra1, int extra2)
         {
-            MemBiter.Module1.iz(1595939267U, Ped, Vehicle, bone, flagA, x, y, z, extra, extra1, extra2);
+            MemBiter.NativeLayer.CallNative(1595939267U, Ped, Vehicle, bone, flagA, x, y, z, extra, extra1, extra2);
         }
 
         public unsafe static void SetRecToPointNearCoord(int vehicle, float x, float y, float z)
         {
-            MemBiter.Module1.jc(2071143520U, vehicle, x, y, z);
+            MemBiter.NativeLayer.CallNative(2071143520U, vehicle, x, y, z);
         }
 
         public unsafe static void SetFOVChannelScript(int bl)
         {
-            MemBiter.Module1.jd(1431955472U, bl);
+            MemBiter.NativeLayer.CallNative(1431955472U, bl);
         }
 
         public unsafe static void SetCarFOVMax(float fmax)
         {
-            MemBiter.Module1.je(1772434737U, fmax);
+            MemBiter.NativeLayer.CallNative(1772434737U, fmax);
         }
 
         public unsafe static void SetCarFOVMin(float fmin)
         {
-            MemBiter.Module1.je(678903955U, fmin);
+            MemBiter.NativeLayer.CallNative(678903955U, fmin);
         }
 
         public unsafe static void SetCarFOVStartSpeed(float fStartSpeed)
         {
-            MemBiter.Module1.je(118142940U, fStartSpeed);
+            MemBiter.NativeLayer.CallNative(118142940U, fStartSpeed);
         }
 
         public unsafe static void SetCarFOVRate(float fRate)
         {
-            MemBiter.Module1.je(1397740750U, fRate);
+            MemBiter.NativeLayer.CallNative(1397740750U, fRate);
         }
 
         public unsafe static void ApplyForceToObject(int objHandle, int param1, float x, float y, float z, float rx, float ry, float rz, int param2, int param3, int param4, int param5)
         {
-            MemBiter.Module1.ja(3036455417U, objHandle, param1, x, y, z, rx, ry, rz, param2, param3, param4, param5);
+            MemBiter.NativeLayer.CallNative(3036455417U, objHandle, param1, x, y, z, rx, ry, rz, param2, param3, param4, param5);
         }
 
         public unsafe static void setVisibility(float x, float y, float z, float radius, int model, int state)
         {
-            MemBiter.Module1.ix(1882173163U, x, y, z, radius, model, state);
+            MemBiter.NativeLayer.CallNative(1882173163U, x, y, z, radius, model, state);
         }
         /// <summary>
         /// Same argument shape as setVisibility; only the function hash differs.
         /// </summary>
         public unsafe static void setCollision(float x, float y, float z, float radius, int model, int state)
         {
-            MemBiter.Module1.ix(2281975239U, x, y, z, radius, model, state);
+            MemBiter.NativeLayer.CallNative(2281975239U, x, y, z, radius, model, state);
         }
 
         public unsafe static int GetInt(int offset, int address)
@@ -318,7 +317,7 @@ namespace MemBiter
         /// </summary>
         public unsafe static int GetAddressOfItemInPool(int PoolOffset, int handle)
         {
-            int pool = *(int*)((int)MemBiter.Module1.jh() + PoolOffset);
+            int pool = *(int*)((int)MemBiter.NativeLayer.GetImageBase() + PoolOffset);
             return *(int*)pool + (handle >> 8) * *(int*)(pool + 12);
         }
 
@@ -327,7 +326,7 @@ namespace MemBiter
         /// </summary>
         public static int getAddressOfArray(int index)
         {
-            return (int)MemBiter.Module1.jh() + 0x1200000 + index * 0x110;
+            return (int)MemBiter.NativeLayer.GetImageBase() + 0x1200000 + index * 0x110;
         }
 
         /// <summary>
@@ -336,7 +335,7 @@ namespace MemBiter
         /// </summary>
         public unsafe static int getAddressofRecording(VehicleRecordingEx[] recording)
         {
-            VehicleRecordingEx* frames = (VehicleRecordingEx*)MemBiter.Module1.jg((uint)(recording.Length * 32));
+            VehicleRecordingEx* frames = (VehicleRecordingEx*)MemBiter.NativeLayer.Allocate((uint)(recording.Length * 32));
             for (int counter = 0; counter < recording.Length; counter++)
                 frames[counter] = recording[counter];
             return (int)frames;
@@ -349,7 +348,7 @@ namespace MemBiter
         public unsafe static int getPtrEmptyRecording(int ID, int count)
         {
             releaseRRRPointer(ID);
-            *(int*)((int)usedAddresses + (ID * 4)) = (int)MemBiter.Module1.jg((uint)(count * 32));
+            *(int*)((int)usedAddresses + (ID * 4)) = (int)MemBiter.NativeLayer.Allocate((uint)(count * 32));
             return checkNull(ID);
         }
 
@@ -358,27 +357,27 @@ namespace MemBiter
         /// </summary>
         public unsafe static int getModelInfoInt(int modelIndex, int arrayOffset, int offset)
         {
-            return GetInt(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4));
+            return GetInt(offset, *(int*)((int)MemBiter.NativeLayer.GetImageBase() + arrayOffset + modelIndex * 4));
         }
 
         public unsafe static float getModelInfoFloat(int modelIndex, int arrayOffset, int offset)
         {
-            return GetFloat(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4));
+            return GetFloat(offset, *(int*)((int)MemBiter.NativeLayer.GetImageBase() + arrayOffset + modelIndex * 4));
         }
 
         public unsafe static void setModelInfoInt(int modelIndex, int arrayOffset, int offset, int value)
         {
-            SetInt(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+            SetInt(offset, *(int*)((int)MemBiter.NativeLayer.GetImageBase() + arrayOffset + modelIndex * 4), value);
         }
 
         public unsafe static void setModelInfoFloat(int modelIndex, int arrayOffset, int offset, float value)
         {
-            SetFloat(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+            SetFloat(offset, *(int*)((int)MemBiter.NativeLayer.GetImageBase() + arrayOffset + modelIndex * 4), value);
         }
 
         public unsafe static void setModelInfoByte(int modelIndex, int arrayOffset, int offset, int value)
         {
-            SetByte(offset, *(int*)((int)MemBiter.Module1.jh() + arrayOffset + modelIndex * 4), value);
+            SetByte(offset, *(int*)((int)MemBiter.NativeLayer.GetImageBase() + arrayOffset + modelIndex * 4), value);
         }
     }
 }

@@ -15,12 +15,11 @@ namespace CrtSupport
         {
             // Taken stays false if Enter fails, so finally releases the lock only when it was
             // acquired.
-            bool obj = false;
+            bool lockTaken = false;
             System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
             try
             {
-                System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
-                Monitor.Enter(ModuleUninitializer.@lock, ref obj);
+                Monitor.Enter(ModuleUninitializer.@lock, ref lockTaken);
                 // Preparing the delegate ahead of time lets it run during unload without needing
                 // new JIT work.
                 System.Runtime.CompilerServices.RuntimeHelpers.PrepareDelegate(handler);
@@ -28,7 +27,7 @@ namespace CrtSupport
             }
             finally
             {
-                if (obj)
+                if (lockTaken)
                 {
                     Monitor.Exit(ModuleUninitializer.@lock);
                 }
@@ -59,14 +58,13 @@ namespace CrtSupport
         [System.Security.SecurityCritical]
         private void SingletonDomainUnload(object source, System.EventArgs arguments)
         {
-            bool flag = false;
+            bool lockTaken = false;
             System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
             try
             {
-                System.Runtime.CompilerServices.RuntimeHelpers.PrepareConstrainedRegions();
                 // Holding the lock stops AddHandler from changing the stack while it is
                 // enumerated.
-                Monitor.Enter(ModuleUninitializer.@lock, ref flag);
+                Monitor.Enter(ModuleUninitializer.@lock, ref lockTaken);
                 System.Collections.IEnumerator enumerator = base.GetEnumerator();
                 try
                 {
@@ -87,7 +85,7 @@ namespace CrtSupport
             }
             finally
             {
-                if (flag)
+                if (lockTaken)
                 {
                     Monitor.Exit(ModuleUninitializer.@lock);
                 }

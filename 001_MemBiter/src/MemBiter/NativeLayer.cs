@@ -8,7 +8,7 @@ namespace MemBiter
     /// Native layer: memory below 2 GB (so the int pointer casts of Functions hold), the game
     /// image's base, natives called by hash through the game's native table, and pool handles.
     /// </summary>
-    public unsafe static class Module1
+    public unsafe static class NativeLayer
     {
         const uint ImageBase = 0x10000000;
         const uint NativeTable = 0x1F00000;
@@ -25,9 +25,9 @@ namespace MemBiter
         static long nextAddress = 0x40000000;
 
         /// <summary>
-        /// Zeroed block below 2 GB. A 16-byte header in front of it keeps the mapped length for ji.
+        /// Zeroed block below 2 GB. A 16-byte header in front of it keeps the mapped length for Free.
         /// </summary>
-        public static void* jg(uint size)
+        public static void* Allocate(uint size)
         {
             long length = (size + 16L + 0xFFF) & ~0xFFFL;
             // A freed block of the same length is used again, zeroed, before new memory is mapped.
@@ -58,7 +58,7 @@ namespace MemBiter
             return null;
         }
 
-        public static void ji(void* p)
+        public static void Free(void* p)
         {
             if (p == null)
                 return;
@@ -73,12 +73,12 @@ namespace MemBiter
 
         static readonly Dictionary<long, Stack<long>> freed = new Dictionary<long, Stack<long>>();
 
-        public static void ji(int p)
+        public static void Free(int p)
         {
-            ji((void*)p);
+            Free((void*)p);
         }
 
-        public static uint jh()
+        public static uint GetImageBase()
         {
             return ImageBase;
         }
@@ -116,37 +116,37 @@ namespace MemBiter
             return *(int*)&f;
         }
 
-        public static void iw(uint hash, int a, int b, int c, int d, int e)
+        public static void CallNative(uint hash, int a, int b, int c, int d, int e)
         {
             Call(hash, a, b, c, d, e);
         }
 
-        public static void iz(uint hash, int a, int b, int c, int d, float x, float y, float z, float e, int f, int g)
+        public static void CallNative(uint hash, int a, int b, int c, int d, float x, float y, float z, float e, int f, int g)
         {
             Call(hash, a, b, c, d, F(x), F(y), F(z), F(e), f, g);
         }
 
-        public static void ja(uint hash, int a, int b, float x, float y, float z, float rx, float ry, float rz, int c, int d, int e, int f)
+        public static void CallNative(uint hash, int a, int b, float x, float y, float z, float rx, float ry, float rz, int c, int d, int e, int f)
         {
             Call(hash, a, b, F(x), F(y), F(z), F(rx), F(ry), F(rz), c, d, e, f);
         }
 
-        public static void jc(uint hash, int a, float x, float y, float z)
+        public static void CallNative(uint hash, int a, float x, float y, float z)
         {
             Call(hash, a, F(x), F(y), F(z));
         }
 
-        public static void jd(uint hash, int a)
+        public static void CallNative(uint hash, int a)
         {
             Call(hash, a);
         }
 
-        public static void je(uint hash, float x)
+        public static void CallNative(uint hash, float x)
         {
             Call(hash, F(x));
         }
 
-        public static void ix(uint hash, float x, float y, float z, float r, int a, int b)
+        public static void CallNative(uint hash, float x, float y, float z, float r, int a, int b)
         {
             Call(hash, F(x), F(y), F(z), F(r), a, b);
         }
@@ -155,7 +155,7 @@ namespace MemBiter
         /// The pool struct {objects, flags, count, entrySize}: a flag byte with 0x80 set marks a
         /// free slot; a used slot's handle is (index &lt;&lt; 8) | flag.
         /// </summary>
-        public static int[] gb(int addressOfPoolPointer)
+        public static int[] GetPoolHandles(int addressOfPoolPointer)
         {
             int pool = *(int*)addressOfPoolPointer;
             byte* flags = (byte*)*(int*)(pool + 4);
@@ -164,16 +164,6 @@ namespace MemBiter
                 if ((flags[i] & 0x80) == 0)
                     handles.Add((i << 8) | flags[i]);
             return handles.ToArray();
-        }
-
-        public static int[] gj(int addressOfPoolPointer)
-        {
-            return gb(addressOfPoolPointer);
-        }
-
-        public static int[] gk(int addressOfPoolPointer)
-        {
-            return gb(addressOfPoolPointer);
         }
     }
 }
