@@ -79,13 +79,13 @@ public unsafe class FunctionsTests
         Image.Map();
         int handling = Image.HandlingIndex("sultan");
         int model = Image.ModelIndex(Image.Hash("SULTAN"), handling);
-        Assert.Equal(handling, Functions.getModelInfoInt(model, 0x15F73B0, 140));
+        Assert.Equal(handling, Functions.getModelInfoInt(model, Image.ModelInfoArray, 140));
         Assert.Equal("SULTAN", Marshal.PtrToStringAnsi((IntPtr)Functions.getAddressOfArray(handling)));
-        Functions.setModelInfoInt(model, 0x15F73B0, 140, 2);
-        Functions.setModelInfoFloat(model, 0x15F73B0, 56, 1.25f);
-        Assert.Equal(2, Functions.getModelInfoInt(model, 0x15F73B0, 140));
-        Assert.Equal(1.25f, Functions.getModelInfoFloat(model, 0x15F73B0, 56));
-        Functions.setModelInfoInt(model, 0x15F73B0, 140, handling);
+        Functions.setModelInfoInt(model, Image.ModelInfoArray, 140, 2);
+        Functions.setModelInfoFloat(model, Image.ModelInfoArray, 56, 1.25f);
+        Assert.Equal(2, Functions.getModelInfoInt(model, Image.ModelInfoArray, 140));
+        Assert.Equal(1.25f, Functions.getModelInfoFloat(model, Image.ModelInfoArray, 56));
+        Functions.setModelInfoInt(model, Image.ModelInfoArray, 140, handling);
     }
 
     [Fact]

@@ -1,7 +1,7 @@
 Imports GTA
 
 ''' <summary>
-''' Bots and the race (jobs J3, J4, J5, J11, J15): carrec001 in slot 1, the shipped ini applied
+''' Bots and the race: carrec001 in slot 1, the shipped ini applied
 ''' with F9, the Playback menu open; bots spawned, raced, timed and cleared as a player does it.
 ''' </summary>
 Public Class BotsRaceTests
@@ -36,7 +36,7 @@ Public Class BotsRaceTests
     End Function
 
     Private Shared Function SlotStatus() As Integer
-        Return MemBiter.Functions.GetInt(16 + &HC, MemBiter.Functions.getBase2 + 18719104)
+        Return MemBiter.Functions.GetInt(16 + &HC, MemBiter.Functions.getBase2 + GameProcess.Image.RecordingSlots)
     End Function
 
     <Fact>

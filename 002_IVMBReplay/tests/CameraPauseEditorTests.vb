@@ -1,7 +1,7 @@
 Imports GTA
 
 ''' <summary>
-''' J12 free camera and spectating, J14 pausing the game, J16 timecycle and handling editors.
+''' Free camera and spectating, pausing the game, timecycle and handling editors.
 ''' </summary>
 Public Class CameraPauseEditorTests
     ' The stand-in's world state that no GTA member shows (timecycle modifier, pause).
@@ -48,13 +48,13 @@ Public Class CameraPauseEditorTests
     <Fact>
     Public Sub F6FreeCameraMovesWarpsAboveSharpCurvesAndGivesControlBack()
         Dim host = Start(0)
-        Dim gameCam = Game.CurrentCamera.Position
+        Dim gameCamPosition = Game.CurrentCamera.Position
         host.Line("key F6")
         Dim cam = Game.CurrentCamera
-        Assert.True(cam.isActive And Near(gameCam, cam.Position))
+        Assert.True(cam.isActive And Near(gameCamPosition, cam.Position))
         host.Line("hold W") : host.Line("wait 5") : host.Line("release W") : host.Line("move 20 0")
         Assert.False(Game.LocalPlayer.CanControlCharacter)
-        Assert.True(Near(gameCam + New Vector3(0, 5, 0), cam.Position))
+        Assert.True(Near(gameCamPosition + New Vector3(0, 5, 0), cam.Position))
         Assert.Equal(-10.0F, cam.Heading, 2)
         Dim here = cam.Position
         For Each wrong In {"warp abc", "warp 99", "warp -1", "warp 0 1"}

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Menus (J19), help and tips (J18) and the HUD (J0). The menu's shared state outlives a Host, so
+''' Menus, help and tips and the HUD. The menu's shared state outlives a Host, so
 ''' each test starts it closed on the main menu and leaves it so.
 ''' </summary>
 Public Class MenuTests

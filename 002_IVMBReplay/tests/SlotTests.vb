@@ -8,7 +8,7 @@ Imports GTA
 Public Class SlotTests
     ''' <summary>A cell of the game's recording slot table: +4 frames, +8 size, +0xC status.</summary>
     Shared Function Cell(slot As Integer, off As Integer) As Integer
-        Return Marshal.ReadInt32(New IntPtr(&H10000000 + 18719104 + slot * 16 + off))
+        Return Marshal.ReadInt32(New IntPtr(GameProcess.Image.Base + GameProcess.Image.RecordingSlots + slot * 16 + off))
     End Function
 
     Shared Function Car() As Vehicle

@@ -1,7 +1,7 @@
 Imports GTA
 
 ''' <summary>
-''' Recording and export, the track display, track point editing and settings (jobs J7 to J10),
+''' Recording and export, the track display, track point editing and settings,
 ''' given as a player gives them: keys, mouse, menus and console lines.
 ''' </summary>
 Public Class TrackTests
