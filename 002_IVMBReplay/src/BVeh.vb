@@ -627,21 +627,16 @@ Public Class BVeh
         End If
         ' The target speed is converted from km/h to distance per second. Example: 108 km/h gives
         ' 30.
-        Dim quad As Single = TARGET_SPEED(id) / 3.6
+        Dim stepDistance As Single = TARGET_SPEED(id) / 3.6
         If (AutoTimer < getTimerA) Then
             AutoTimer = getTimerA() + 1000
-            Dim dev = quad
-            If (quad < DRIVERS(id).Position.DistanceTo(TARGETPOS(id))) Then
-                quad = DRIVERS(id).Position.DistanceTo(TARGETPOS(id))
+            If (stepDistance < DRIVERS(id).Position.DistanceTo(TARGETPOS(id))) Then
+                stepDistance = DRIVERS(id).Position.DistanceTo(TARGETPOS(id))
 
             End If
 
-            If (DRIVERS(id).Position.DistanceTo(TARGETPOS(id)) <= quad) Then
+            If (DRIVERS(id).Position.DistanceTo(TARGETPOS(id)) <= stepDistance) Then
 
-                Dim plierCURR As Integer = REC_CURRENT(id) + 1
-                If (plierCURR >= REC_POS.Count) Then
-                    plierCURR = 10
-                End If
                 ' At the end of the recording the driver wraps to point 10, or to point 0 when the
                 ' recording has no point 10.
                 If (REC_CURRENT(id) + 1 < REC_POS.Count) Then
@@ -678,7 +673,7 @@ Public Class BVeh
             Return
         End If
 
-        Dim MEMORY_ADDRESS_VEHICLE = MemBiter.Functions.GetInt(4948, DRIVERS_ADD.Item(ID))
+        Dim VEHICLE_TYPE = MemBiter.Functions.GetInt(CVehicle.EntityOffset.VehicleType, DRIVERS_ADD.Item(ID))
 
 		Dim localOffsetPos = Driver.GetOffset(TARGETPOS(ID))
 
@@ -776,25 +771,25 @@ Public Class BVeh
             If (Not Game.Exists(Ped)) Then
                 Return
             End If
-            Dim MEMORY_ADDRESS_FRICTION As Single = MemBiter.Functions.GetFloat(1896, driverAddress)
-            ' Friction values are written only when the int read at 4948 is 0. FRICTION_FRONT_FIX
-            ' and FRICTION_REAR_FIX are used while the value at 1896 is above FRIC_MIN, and 4
+            Dim CURRENT_FRICTION As Single = MemBiter.Functions.GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, driverAddress)
+            ' Friction values are written only when VEHICLE_TYPE is 0. FRICTION_FRONT_FIX
+            ' and FRICTION_REAR_FIX are used while CURRENT_FRICTION is above FRIC_MIN, and 4
             ' otherwise.
-            If (MEMORY_ADDRESS_VEHICLE = 0) Then
+            If (VEHICLE_TYPE = 0) Then
 
-                If (MEMORY_ADDRESS_FRICTION > FRIC_MIN) Then
+                If (CURRENT_FRICTION > FRIC_MIN) Then
 
-                    MemBiter.Functions.SetFloat(5448, driverAddress, FRICTION_FRONT_FIX)
-                    MemBiter.Functions.SetFloat(6184, driverAddress, FRICTION_FRONT_FIX)
-                    MemBiter.Functions.SetFloat(5816, driverAddress, FRICTION_REAR_FIX)
-                    MemBiter.Functions.SetFloat(6552, driverAddress, FRICTION_REAR_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel0Friction, driverAddress, FRICTION_FRONT_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel2Friction, driverAddress, FRICTION_FRONT_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel1Friction, driverAddress, FRICTION_REAR_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel3Friction, driverAddress, FRICTION_REAR_FIX)
 
                 Else
 
-                    MemBiter.Functions.SetFloat(5448, driverAddress, 4)
-                    MemBiter.Functions.SetFloat(6184, driverAddress, 4)
-                    MemBiter.Functions.SetFloat(5816, driverAddress, 4)
-                    MemBiter.Functions.SetFloat(6552, driverAddress, 4)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel0Friction, driverAddress, 4)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel2Friction, driverAddress, 4)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel1Friction, driverAddress, 4)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel3Friction, driverAddress, 4)
 
                 End If
 
@@ -802,24 +797,24 @@ Public Class BVeh
             ' While N or M is held, every driver processed this frame gets 2 written to the front
             ' or rear pair, after the values above.
             If (Game.isKeyPressed(Keys.N)) Then
-                MemBiter.Functions.SetFloat(5448, driverAddress, 2)
-                MemBiter.Functions.SetFloat(6184, driverAddress, 2)
+                MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel0Friction, driverAddress, 2)
+                MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel2Friction, driverAddress, 2)
 
             End If
             If (Game.isKeyPressed(Keys.M)) Then
-                MemBiter.Functions.SetFloat(5816, driverAddress, 2)
-                MemBiter.Functions.SetFloat(6552, driverAddress, 2)
+                MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel1Friction, driverAddress, 2)
+                MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel3Friction, driverAddress, 2)
 
             End If
 
 
-            Dim IS_CRASHED As Boolean = MemBiter.Functions.GetByte(336, driverAddress) <> 0
-            Dim OCCUPIED_BY_ADDRESS As Integer = MemBiter.Functions.GetInt(340, driverAddress)
-            Dim OCCUPIED_CLASS As CEntity.EntityType
+            Dim IS_CRASHED As Boolean = MemBiter.Functions.GetByte(CEntity.EntityOffset.HasCollidedWithAnything, driverAddress) <> 0
+            Dim COLLIDED_WITH_ADDRESS As Integer = MemBiter.Functions.GetInt(CEntity.EntityOffset.LastCollidedEntity, driverAddress)
+            Dim COLLIDED_CLASS As CEntity.EntityType
 
-            If (OCCUPIED_BY_ADDRESS > 0 And IS_CRASHED) Then
-                OCCUPIED_CLASS = MemBiter.Functions.GetByte(40, OCCUPIED_BY_ADDRESS)
-                If (OCCUPIED_CLASS = CEntity.EntityType.World And Driver.Speed * 3.6 > 30) Then
+            If (COLLIDED_WITH_ADDRESS > 0 And IS_CRASHED) Then
+                COLLIDED_CLASS = MemBiter.Functions.GetByte(CEntity.EntityOffset.EntityType, COLLIDED_WITH_ADDRESS)
+                If (COLLIDED_CLASS = CEntity.EntityType.World And Driver.Speed * 3.6 > 30) Then
 
 
                 End If
@@ -828,7 +823,7 @@ Public Class BVeh
 
             Dim ONSCREEN_SPEED_PHYSICS As Integer
 
-            If (MemBiter.Functions.GetFloat(1896, driverAddress) = 0.0F) Then
+            If (MemBiter.Functions.GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, driverAddress) = 0.0F) Then
 
                 ' And binds tighter than Or, so this reads as: below target speed, or (gas wanted
                 ' and target within MAX_GAS_OFFSET_X sideways and heading error under
@@ -838,7 +833,7 @@ Public Class BVeh
                     Native.Function.Call("TASK_CAR_TEMP_ACTION", New Parameter() {Driver.GetPedOnSeat(VehicleSeat.Driver), Driver, 23, 1})
 
 
-                ElseIf (Driver.Speed * 3.6 >= TARGET_SPEED(ID) Or TARGET_GAS(ID) = 0.0F Or MemBiter.Functions.GetFloat(1896, driverAddress) = -1.0F) Then
+                ElseIf (Driver.Speed * 3.6 >= TARGET_SPEED(ID) Or TARGET_GAS(ID) = 0.0F Or MemBiter.Functions.GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, driverAddress) = -1.0F) Then
                     Native.Function.Call("TASK_CAR_TEMP_ACTION", New Parameter() {Driver.GetPedOnSeat(VehicleSeat.Driver), Driver, 23, 1})
 
                     If REC_HEAD(REC_CURRENT(ID)) - DRIVERS(ID).Heading > 30 Then
@@ -847,7 +842,7 @@ Public Class BVeh
                 End If
             End If
 
-            If ((Driver.Speed * 3.6 >= MAX_SPEED) Or (MemBiter.Functions.GetFloat(1896, driverAddress) > 0.01 Or (TARGET_GAS(ID) = 0 And TARGET_BREAK(ID) > 0))) Then
+            If ((Driver.Speed * 3.6 >= MAX_SPEED) Or (MemBiter.Functions.GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, driverAddress) > 0.01 Or (TARGET_GAS(ID) = 0 And TARGET_BREAK(ID) > 0))) Then
                 isOvertake = False
                 Game.DisplayText("too fast")
 
@@ -865,7 +860,6 @@ Public Class BVeh
             If (SPEED_DELAY > getTimerA() Or GTA.Game.isGameKeyPressed(GTA.GameKey.MoveDown)) Then
 
             End If
-            Dim bw As Integer = 0
 
             If (isCrashPossible(ID) = True) Then
 
@@ -911,19 +905,19 @@ Public Class BVeh
             Dim doPathfind As Boolean = True
             ' These turns only happen when the target is more than 2 units behind the car. The
             ' side is chosen from the sign of X, and at X exactly 0 no action is issued.
-            If (localPosOffset.Y <= 0 - 2 * 1.0) Then
+            If (localPosOffset.Y <= -2.0) Then
 
                 If (localPosOffset.X < 0) Then
                     Native.Function.Call("TASK_CAR_TEMP_ACTION", New Parameter() {Driver.GetPedOnSeat(VehicleSeat.Driver), Driver, 14, 1})
 
 
                 ElseIf (localPosOffset.X > 0) Then
-                    Native.Function.Call("TASK_CAR_TEMP_ACTION", New Parameter() {Driver.GetPedOnSeat(VehicleSeat.Driver), Driver, 13, 0 - 1})
+                    Native.Function.Call("TASK_CAR_TEMP_ACTION", New Parameter() {Driver.GetPedOnSeat(VehicleSeat.Driver), Driver, 13, -1})
 
 
                 End If
 
-                If (localPosOffset.Y < 0 - 9 * 1.0 And REC_CURRENT(ID) + 1 < REC_POS.Count) Then
+                If (localPosOffset.Y < -9.0 And REC_CURRENT(ID) + 1 < REC_POS.Count) Then
 
                 End If
             End If
@@ -932,7 +926,7 @@ Public Class BVeh
             End If
 
 
-            If (Driver.CurrentRPM < 0.93 And MemBiter.Functions.GetFloat(1896, driverAddress) < 0.01) Then
+            If (Driver.CurrentRPM < 0.93 And MemBiter.Functions.GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, driverAddress) < 0.01) Then
 
             End If
 
@@ -976,8 +970,8 @@ Public Class BVeh
                 End If
                 ' If another vehicle is within 10 units of the point, the driver is shifted 7
                 ' units along heading minus 90 degrees to avoid landing on it.
-                Dim x = World.GetClosestVehicle(REC_POS(DEST), 10.0F)
-                If (Game.Exists(x)) Then
+                Dim nearbyCar = World.GetClosestVehicle(REC_POS(DEST), 10.0F)
+                If (Game.Exists(nearbyCar)) Then
                     DRIVERS(ID).Position = REC_POS(DEST) - Helper.HeadingToDirection(REC_HEAD(DEST) - 90) * 7.0F
                 Else
                     DRIVERS(ID).Position = REC_POS(DEST)
@@ -1012,12 +1006,12 @@ Public Class BVeh
 
 
     ''' <summary>
-    ''' Power 0 releases. For other values the branch depends on the byte at 4948. In the second
+    ''' Power 0 releases. For other values the branch depends on the VehicleType byte. In the second
     ''' branch the first pair gets half the power: Power 0.5 writes 0.25 and 0.5.
     ''' </summary>
     Public Sub blockWheels(ByVal address As Integer, ByVal Power As Single)
 
-        If (MemBiter.Functions.GetByte(4948, address) = 1) Then
+        If (MemBiter.Functions.GetByte(CVehicle.EntityOffset.VehicleType, address) = 1) Then
             If (Power = 0) Then
 
                 MemBiter.Functions.SetFloat(5328, address, 1.0F)
@@ -1029,11 +1023,11 @@ Public Class BVeh
 
             End If
         Else
-            MemBiter.Functions.SetFloat(5752, address, Power / 2)
-            MemBiter.Functions.SetFloat(6488, address, Power / 2)
+            MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel0BlockStrength, address, Power / 2)
+            MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel2BlockStrength, address, Power / 2)
 
-            MemBiter.Functions.SetFloat(6120, address, Power)
-            MemBiter.Functions.SetFloat(6856, address, Power)
+            MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel1BlockStrength, address, Power)
+            MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel3BlockStrength, address, Power)
 
         End If
     End Sub
@@ -1050,19 +1044,18 @@ Public Class BVeh
         End If
 
         If (Game.Exists(DRIVERS(ID))) Then
-            Dim STEER_ADDRESS = DRIVERS_ADD.Item(ID)
-            Dim CAR_CAM_OFFSET_X = DRIVERS(ID).GetOffset(TARGETPOS(ID)).X
-            Dim CAM_OFFSET_Y = DRIVERS(ID).GetOffset(TARGETPOS(ID)).Y
+            Dim driverAddress = DRIVERS_ADD.Item(ID)
+            Dim TARGET_OFFSET_X = DRIVERS(ID).GetOffset(TARGETPOS(ID)).X
+            Dim TARGET_OFFSET_Y = DRIVERS(ID).GetOffset(TARGETPOS(ID)).Y
             Dim X As Vector3 = DRIVERS(ID).Position
             Dim temp As Vector3 = TARGETPOS(ID)
             Dim ang = angleBetween(X, temp)
 
-            Dim CURRENT_STEER_ANGLE = MemBiter.Functions.GetFloat(4312, STEER_ADDRESS)
 
 
-            If (CAR_CAM_OFFSET_X > STEER_DISTANCE) Then
+            If (TARGET_OFFSET_X > STEER_DISTANCE) Then
                 TARGET_STEER(ID) -= 0.01
-                If (CAR_CAM_OFFSET_X > 3) Then
+                If (TARGET_OFFSET_X > 3) Then
                     TARGET_STEER(ID) -= 0.05
                 End If
 
@@ -1072,12 +1065,12 @@ Public Class BVeh
                 ' The value goes through a text round trip, and the memory write happens only when
                 ' that parse succeeds.
                 If (Single.TryParse(TARGET_STEER(ID), TARGET_STEER(ID))) Then
-                    MemBiter.Functions.SetFloat(4312, STEER_ADDRESS, TARGET_STEER(ID))
+                    MemBiter.Functions.SetFloat(4312, driverAddress, TARGET_STEER(ID))
                 End If
 
-            ElseIf (CAR_CAM_OFFSET_X < -STEER_DISTANCE) Then
+            ElseIf (TARGET_OFFSET_X < -STEER_DISTANCE) Then
                 TARGET_STEER(ID) += 0.01
-                If (CAR_CAM_OFFSET_X < -3) Then
+                If (TARGET_OFFSET_X < -3) Then
                     TARGET_STEER(ID) += 0.05
                 End If
 
@@ -1086,7 +1079,7 @@ Public Class BVeh
                 End If
                 If (Single.TryParse(TARGET_STEER(ID), TARGET_STEER(ID))) Then
 
-                    MemBiter.Functions.SetFloat(4312, STEER_ADDRESS, TARGET_STEER(ID))
+                    MemBiter.Functions.SetFloat(4312, driverAddress, TARGET_STEER(ID))
 
                 End If
 
@@ -1108,7 +1101,7 @@ Public Class BVeh
                 If ((TARGET_STEER(ID) > 0 And TARGET_STEER(ID) <= 0.2) Or (TARGET_STEER(ID) > -0.2 And TARGET_STEER(ID) < 0)) Then
                     TARGET_STEER(ID) = 0.0F
                 End If
-                MemBiter.Functions.SetFloat(4312, STEER_ADDRESS, 0.0F)
+                MemBiter.Functions.SetFloat(4312, driverAddress, 0.0F)
             End If
         End If
     End Sub
@@ -1135,12 +1128,12 @@ Public Class BVeh
             End If
             If (TARGET_BREAK(ID) <> 0.0F) Then
 
-                Dim xx = GetScreenPositionFromWorldCoordinate(TARGETPOS(ID))
+                Dim targetScreenPos = GetScreenPositionFromWorldCoordinate(TARGETPOS(ID))
 
                 If (Game.CurrentCamera.isSphereVisible(TARGETPOS(ID), DRAW_SPHERE_SIZE) And TARGETPOS(ID).DistanceTo(Game.CurrentCamera.Position) < 157) Then
-                    If (xx.X > 50 And xx.X < (Game.Resolution.Width - 50)) Then
-                        INFO_TEXT.PositionX = xx.X
-                        INFO_TEXT.PositionY = xx.Y
+                    If (targetScreenPos.X > 50 And targetScreenPos.X < (Game.Resolution.Width - 50)) Then
+                        INFO_TEXT.PositionX = targetScreenPos.X
+                        INFO_TEXT.PositionY = targetScreenPos.Y
                         INFO_TEXT.WrapText = False
                         INFO_TEXT.Text = "C:" & REC_CURRENT(ID)
                         INFO_TEXT.Font = 0
@@ -1161,11 +1154,11 @@ Public Class BVeh
             Else
 
 
-                Dim xx = GetScreenPositionFromWorldCoordinate(TARGETPOS(ID))
+                Dim targetScreenPos = GetScreenPositionFromWorldCoordinate(TARGETPOS(ID))
                 If (Game.CurrentCamera.isSphereVisible(TARGETPOS(ID), DRAW_SPHERE_SIZE) And TARGETPOS(ID).DistanceTo(Game.CurrentCamera.Position) < 157) Then
-                    If (xx.X > 50 And xx.X < (Game.Resolution.Width - 50)) Then
-                        INFO_TEXT.PositionX = xx.X
-                        INFO_TEXT.PositionY = xx.Y
+                    If (targetScreenPos.X > 50 And targetScreenPos.X < (Game.Resolution.Width - 50)) Then
+                        INFO_TEXT.PositionX = targetScreenPos.X
+                        INFO_TEXT.PositionY = targetScreenPos.Y
                         INFO_TEXT.WrapText = False
                         INFO_TEXT.Font = 0
                         INFO_TEXT.Text = "C:" & REC_CURRENT(ID)
@@ -1207,10 +1200,10 @@ Public Class BVeh
                                                                                         DRAW_SPHERE_SIZE, 100, 100, 200})
 
                 End If
-                Dim xxxx = GetScreenPositionFromWorldCoordinate(REC_POS(PLAYER_CURRENT))
-                If (Game.CurrentCamera.isSphereVisible(REC_POS(PLAYER_CURRENT), DRAW_SPHERE_SIZE) And xxxx.X > 360 And xxxx.X < (Game.Resolution.Width - 360)) Then
-                    PLAYER_TEXT.PositionX = xxxx.X
-                    PLAYER_TEXT.PositionY = xxxx.Y
+                Dim playerScreenPos = GetScreenPositionFromWorldCoordinate(REC_POS(PLAYER_CURRENT))
+                If (Game.CurrentCamera.isSphereVisible(REC_POS(PLAYER_CURRENT), DRAW_SPHERE_SIZE) And playerScreenPos.X > 360 And playerScreenPos.X < (Game.Resolution.Width - 360)) Then
+                    PLAYER_TEXT.PositionX = playerScreenPos.X
+                    PLAYER_TEXT.PositionY = playerScreenPos.Y
                     PLAYER_TEXT.WrapText = False
                 End If
             End If
@@ -1424,7 +1417,7 @@ Public Class BVeh
     ''' Clears every per-point list but leaves drivers and indices as they are. The methods that
     ''' return when REC_POS.Count &lt;= REC_CURRENT(ID) then do nothing.
     ''' </summary>
-    Public Sub xxx()
+    Public Sub clearPoints()
         REC_POS.Clear()
         REC_HEAD.Clear()
         REC_PEDALS.Clear()
@@ -1594,9 +1587,9 @@ Public Class BVeh
                         rec.Handbrake = REC_PEDALS.Item(x).HandBreak
 
 
-                        rec.PositionX = CSng(REC_POS.Item(x).X)
-                        rec.PositionY = CSng(REC_POS.Item(x).Y)
-                        rec.PositionZ = CSng(REC_POS.Item(x).Z)
+                        rec.PositionX = REC_POS.Item(x).X
+                        rec.PositionY = REC_POS.Item(x).Y
+                        rec.PositionZ = REC_POS.Item(x).Z
                         CarrecInOut.record.Add(rec)
                         x += 1
                     End While
@@ -1613,19 +1606,19 @@ Public Class BVeh
         If (GTA.Game.LocalPlayer.Character.isSittingInVehicle()) Then
 
             If (REC) Then
-                Dim factor As Single
+                Dim gas_pedal As Single
                 Dim newGas As Boolean
-                Dim BREAK_MULTIW As Single
+                Dim current_gas As Single
                 Dim Driver As GTA.base.iAddressableObject = GTA.Game.LocalPlayer.Character.CurrentVehicle
 
                 ' A point is also forced whenever this value changes to a new positive value, even
                 ' closer than REC_DENSITY.
-                factor = MemBiter.Functions.GetFloat(4296, Driver.MemoryAddress)
+                gas_pedal = MemBiter.Functions.GetFloat(4296, Driver.MemoryAddress)
 
                 newGas = False
-                If (factor > 0 AndAlso LAST_GAS_PEDAL <> factor) Then
+                If (gas_pedal > 0 AndAlso LAST_GAS_PEDAL <> gas_pedal) Then
 
-                    LAST_GAS_PEDAL = factor
+                    LAST_GAS_PEDAL = gas_pedal
                     newGas = True
                     debugThis("You are now recording...", "")
                 End If
@@ -1641,10 +1634,10 @@ Public Class BVeh
                 If (TARGET_PREV_POS.DistanceTo(GTA.Game.LocalPlayer.Character.CurrentVehicle.Position) >= REC_DENSITY Or newGas) Then
 
 
-                    Dim current_gas As Single
+                    Dim current_hand_break As Single
                     Dim current_break As Single
-                    Dim hand_break As Vector3
-                    Dim fin As Byte
+                    Dim velocity As Vector3
+                    Dim hand_break As Byte
                     Driver = GTA.Game.LocalPlayer.Character.CurrentVehicle
                     Dim addr As Integer = (MemBiter.Functions.GetInt(32, Driver.MemoryAddress))
                     Dim e As RealVector = getRealVector(addr, 0)
@@ -1658,29 +1651,29 @@ Public Class BVeh
                     REC_SPEED.Add(GTA.Game.LocalPlayer.Character.CurrentVehicle.Speed * 3.6)
                     REC_HEAD.Add(GTA.Game.LocalPlayer.Character.CurrentVehicle.Heading)
 
-                    hand_break = GTA.Game.LocalPlayer.Character.CurrentVehicle.Velocity
+                    velocity = GTA.Game.LocalPlayer.Character.CurrentVehicle.Velocity
 
                     ' Each velocity axis is reduced to 0, or to 3.99 when its magnitude is above
                     ' 1.
-                    If (Math.Abs(hand_break.X) > 1.0F) Then
-                        hand_break.X = 3.99F
+                    If (Math.Abs(velocity.X) > 1.0F) Then
+                        velocity.X = 3.99F
                     Else
-                        hand_break.X = 0.0F
+                        velocity.X = 0.0F
                     End If
 
-                    If (Math.Abs(hand_break.Z) > 1.0F) Then
-                        hand_break.Z = 3.99F
+                    If (Math.Abs(velocity.Z) > 1.0F) Then
+                        velocity.Z = 3.99F
                     Else
-                        hand_break.Z = 0.0F
+                        velocity.Z = 0.0F
                     End If
 
-                    If (Math.Abs(hand_break.Y) > 1.0F) Then
-                        hand_break.Y = 3.99F
+                    If (Math.Abs(velocity.Y) > 1.0F) Then
+                        velocity.Y = 3.99F
                     Else
-                        hand_break.Y = 0.0F
+                        velocity.Y = 0.0F
                     End If
 
-                    REC_VELOCITY.Add(hand_break)
+                    REC_VELOCITY.Add(velocity)
 
 
                     ' Times are measured from REC_START_TIME, not from the first point.
@@ -1689,24 +1682,24 @@ Public Class BVeh
                     REC_STEER.Add(MemBiter.Functions.GetFloat(4312, Driver.MemoryAddress))
 
 
-                    BREAK_MULTIW = MemBiter.Functions.GetFloat(4324, Driver.MemoryAddress)
+                    current_gas = MemBiter.Functions.GetFloat(4324, Driver.MemoryAddress)
                     ' Negative readings are stored as 0.
-                    If (BREAK_MULTIW <= 0) Then
-                        BREAK_MULTIW = 0
+                    If (current_gas <= 0) Then
+                        current_gas = 0
                     End If
                     current_break = MemBiter.Functions.GetFloat(4300, Driver.MemoryAddress)
-                    current_gas = MemBiter.Functions.GetByte(3940, Driver.MemoryAddress)
-                    fin = 0
-                    ' fin is 1 only when the byte read is above 100.
-                    If (current_gas > 100) Then
-                        fin = 1
+                    current_hand_break = MemBiter.Functions.GetByte(3940, Driver.MemoryAddress)
+                    hand_break = 0
+                    ' hand_break is 1 only when the byte read is above 100.
+                    If (current_hand_break > 100) Then
+                        hand_break = 1
                     End If
                     If (Game.isKeyPressed(Keys.S)) Then
 
-                        REC_PEDALS.Add(New PEDALS(BREAK_MULTIW, current_break, fin))
+                        REC_PEDALS.Add(New PEDALS(current_gas, current_break, hand_break))
                     Else
 
-                        REC_PEDALS.Add(New PEDALS(BREAK_MULTIW, current_break, fin))
+                        REC_PEDALS.Add(New PEDALS(current_gas, current_break, hand_break))
 
                     End If
 
