@@ -69,7 +69,7 @@ Public Class RecToMemory
     Dim pre_hooked_off As Int32 = 0
     Dim HOOKED_ADDRESS As Int32 = 0
     Public Sub New()
-        ' Bot 0 has to exist before the first tick. Temp_Tick, watchEditKeys and the F7 key all
+        ' Bot 0 has to exist before the first tick. RecToMemory_Tick, watchEditKeys and the F7 key all
         ' index InterCom.BOTS.Item(0) without a count check.
         InterCom.BOTS.Add(New BVeh)
         BindConsoleCommand("inf", New ConsoleCommandDelegate(AddressOf showInfoEx))
@@ -206,10 +206,10 @@ Public Class RecToMemory
                 Dim close_id As Int32 = 0
                 Dim id As Int32 = 0
                 If RRR_Common.WEB_CAM.isActive AndAlso RRRBot.REC_CAR2.Count > 0 Then
-                    For Each e As Vehicle In RRRBot.REC_CAR2
-                        If Game.Exists(e) Then
-                            If RRR_Common.WEB_CAM.Position.DistanceTo(e.Position) < close_dist Then
-                                close_dist = RRR_Common.WEB_CAM.Position.DistanceTo(e.Position)
+                    For Each veh As Vehicle In RRRBot.REC_CAR2
+                        If Game.Exists(veh) Then
+                            If RRR_Common.WEB_CAM.Position.DistanceTo(veh.Position) < close_dist Then
+                                close_dist = RRR_Common.WEB_CAM.Position.DistanceTo(veh.Position)
                                 close_id = id
                             End If
                         End If
@@ -259,7 +259,7 @@ Public Class RecToMemory
         End If
 
     End Sub
-    Private Sub Temp_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
+    Private Sub RecToMemory_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Tick
         drawBot()
         RRR_Checkpoints.createProjTex()
         ' Editing stays on only while R is held and the free camera is active. Releasing R clears
@@ -279,7 +279,6 @@ Public Class RecToMemory
 
         selectClosestBot()
 
-        Dim playerVehicle As Vehicle = Game.LocalPlayer.Character.CurrentVehicle
         If DrawHUD.MENU_ON = True Then
             readRRR()
         End If
@@ -322,7 +321,7 @@ Public Class RecToMemory
         End If
         GTAMenu.displayVeryLongText()
         RRR_Checkpoints.drawDangerous()
-        Dim PLAYER_POSA As Int32 = 1
+        Dim PLAYER_PLACE As Int32 = 1
         If updaterTick < Common.getTimerA + 100 Then
             RRR_Checkpoints.getPlayersPosInRecord(Game.LocalPlayer.Character.CurrentVehicle, 1)
             If (RRR_Checkpoints.MARKERS.Count > RRR_Common.PLAYERS_POS) Then Native.Function.Call("SET_OBJECT_LIGHTS", RRR_Checkpoints.MARKERS.Item(RRR_Common.PLAYERS_POS), False)
@@ -333,11 +332,11 @@ Public Class RecToMemory
                     ' Every bot whose current point is above the player's position minus 10 counts
                     ' as ahead. With three bots and two of them ahead, the text reads "Player is
                     ' at: 3 of 4".
-                    If (RRR_Common.BOT_CURRENT_PT.Item(idx) > RRR_Common.PLAYERS_POS - 10) Then PLAYER_POSA = PLAYER_POSA + 1
+                    If (RRR_Common.BOT_CURRENT_PT.Item(idx) > RRR_Common.PLAYERS_POS - 10) Then PLAYER_PLACE = PLAYER_PLACE + 1
                 Next
             End If
 
-            Game.DisplayText("Player is at: " & PLAYER_POSA & " of " & RRRBot.REC_CAR2.Count + 1)
+            Game.DisplayText("Player is at: " & PLAYER_PLACE & " of " & RRRBot.REC_CAR2.Count + 1)
         End If
     End Sub
 
@@ -405,13 +404,13 @@ Public Class RecToMemory
         ' Offset 12 of the slot block is shown as the status, and offset 8 as the byte count.
         ' Dividing by 32 turns bytes into items, so 6400 bytes shows 200 items.
         GTA.Game.DisplayText("Memory rec status: " &
-                             MemBiter.Functions.GetInt(Int32.Parse(RRR_Common.RRR_SLOT) * 16 + 12, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) &
+                             MemBiter.Functions.GetInt(RRR_Common.RRR_SLOT * 16 + 12, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) &
                              "" &
                              vbLf _
-                             & "Items loaded: " & MemBiter.Functions.GetInt(Int32.Parse(RRR_Common.RRR_SLOT) * 16 + 8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) / 32 &
+                             & "Items loaded: " & MemBiter.Functions.GetInt(RRR_Common.RRR_SLOT * 16 + 8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) / 32 &
                              "" &
                              vbLf _
-                             & "Loaded bytes: " & MemBiter.Functions.GetInt(Int32.Parse(RRR_Common.RRR_SLOT) * 16 + 8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) &
+                             & "Loaded bytes: " & MemBiter.Functions.GetInt(RRR_Common.RRR_SLOT * 16 + 8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) &
                              "" &
                              vbLf _
                              & "Target slot: " & RRR_Common.RRR_SLOT & "" &
@@ -422,7 +421,7 @@ Public Class RecToMemory
 
 
     End Sub
-    Private Sub Temp_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub RecToMemory_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles Me.KeyDown
         ' Starts numeric file-id entry with an empty name. Later keys append to it until Enter.
         If e.Key = Keys.Multiply Then
             RRR_Common.FILE_EDITED_NAME = ""
@@ -440,7 +439,7 @@ Public Class RecToMemory
                 DrawHUD.showInfo("~y~" & RRR_Common.FILE_EDITED_NAME, False, 5000)
             End If
             ' Backspace drops the last character and leaves an empty name empty. The same key also
-            ' opens the help text in Temp_Tick.
+            ' opens the help text in RecToMemory_Tick.
             If e.Key = Keys.Back Then
                 If RRR_Common.FILE_EDITED_NAME.Length > 0 Then RRR_Common.FILE_EDITED_NAME = RRR_Common.FILE_EDITED_NAME.Substring(0, RRR_Common.FILE_EDITED_NAME.Length - 1)
                 DrawHUD.showInfo("~y~" & RRR_Common.FILE_EDITED_NAME, False, 5000)
@@ -464,13 +463,13 @@ Public Class RecToMemory
                 End If
 
             Case Keys.J
-                Dim closedveh As Vehicle = World.GetClosestVehicle(Game.LocalPlayer.Character.Position, 10)
+                Dim closestVeh As Vehicle = World.GetClosestVehicle(Game.LocalPlayer.Character.Position, 10)
 
-                If Game.Exists(closedveh) Then
-                    Game.LocalPlayer.Character.Task.EnterVehicle(closedveh, VehicleSeat.AnyPassenger)
+                If Game.Exists(closestVeh) Then
+                    Game.LocalPlayer.Character.Task.EnterVehicle(closestVeh, VehicleSeat.AnyPassenger)
 
                     If Game.isKeyPressed(Keys.LControlKey) Then
-                        Game.LocalPlayer.Character.WarpIntoVehicle(closedveh, VehicleSeat.Driver)
+                        Game.LocalPlayer.Character.WarpIntoVehicle(closestVeh, VehicleSeat.Driver)
                     End If
                 End If
             Case Keys.Oemplus
@@ -579,9 +578,9 @@ Public Class RecToMemory
                 RRR_Common.BOT_MAX_SPEED.Item(0) = 1.0F
                 RRR_Common.BOT_MAX_SPEED.Item(1) = 1.0F
                 RRR_Common.BOT_MAX_SPEED.Item(2) = 1.0F
-                Dim vbv As GTA.base.iAddressableObject = Game.LocalPlayer.Character.CurrentVehicle
+                Dim playerVehicle As GTA.base.iAddressableObject = Game.LocalPlayer.Character.CurrentVehicle
                 ' Prints the player vehicle's memory address in hex; on foot there is none.
-                If vbv IsNot Nothing Then Game.Console.Print(Hex(vbv.MemoryAddress()))
+                If playerVehicle IsNot Nothing Then Game.Console.Print(Hex(playerVehicle.MemoryAddress()))
                 If RRRBot.REC_CAR2.Count > RRR_Common.CURRENT_BOT Then
                     If Game.isKeyPressed(Keys.LControlKey) Then
                         If Game.Exists(RRR_Common.WEB_CAM) Then
@@ -652,17 +651,17 @@ Public Class RecToMemory
                     Common.debugThis("GAME SIMULATION UNPAUSED", "")
                 End If
             Case Keys.D8
-                Dim newVehicle As Vehicle
+                Dim playerVehicle As Vehicle
 
-                newVehicle = Player.Character.CurrentVehicle
-                If Game.Exists(newVehicle) Then
+                playerVehicle = Player.Character.CurrentVehicle
+                If Game.Exists(playerVehicle) Then
                     ' The player moves to the front passenger seat first. A driver is created only
                     ' when the driver seat is then empty.
                     Player.Character.WarpIntoVehicle(Player.Character.CurrentVehicle, VehicleSeat.RightFront)
-                    If Not Game.Exists(newVehicle.GetPedOnSeat(VehicleSeat.Driver)) Then
+                    If Not Game.Exists(playerVehicle.GetPedOnSeat(VehicleSeat.Driver)) Then
 
 
-                        Dim newPed As Ped = newVehicle.CreatePedOnSeat(VehicleSeat.Driver)
+                        Dim newPed As Ped = playerVehicle.CreatePedOnSeat(VehicleSeat.Driver)
 
                         If Game.Exists(newPed) Then
                             ' Clearing tasks leaves the new driver with no task of its own.
@@ -764,11 +763,11 @@ Public Class RecToMemory
                 ' i counts every entry, including vehicles that no longer exist, so it stays
                 ' aligned with BOT_MAX_SPEED and BOT_AI. BOT_AI is set even when no playback is
                 ' running.
-                For Each Vehicle As GTA.Vehicle In RRRBot.REC_CAR2
-                    If Game.Exists(Vehicle) Then
-                        If Native.Function.Call(Of Boolean)("IS_PLAYBACK_GOING_ON_FOR_CAR", Vehicle, RRR_Common.RRR_SLOT) = True Then
-                            Native.Function.Call("CHANGE_PLAYBACK_TO_USE_AI", Vehicle)
-                            Native.Function.Call("SET_PLAYBACK_SPEED", Vehicle, RRR_Common.BOT_MAX_SPEED(i))
+                For Each veh As GTA.Vehicle In RRRBot.REC_CAR2
+                    If Game.Exists(veh) Then
+                        If Native.Function.Call(Of Boolean)("IS_PLAYBACK_GOING_ON_FOR_CAR", veh, RRR_Common.RRR_SLOT) = True Then
+                            Native.Function.Call("CHANGE_PLAYBACK_TO_USE_AI", veh)
+                            Native.Function.Call("SET_PLAYBACK_SPEED", veh, RRR_Common.BOT_MAX_SPEED(i))
 
                         End If
 
@@ -808,11 +807,10 @@ Public Class RecToMemory
         ' Both values must be positive. An unallocated or empty slot is not touched.
         If c_base > 0 And c_size > 0 Then
             For p As Int32 = 0 To c_size - 1
-                Dim golm = MemBiter.Functions.GetFloat(28, c_base + 32 * p)
                 ' This adds FloatValue to the float at offset 28 of every entry. Running it again
                 ' adds the value again. Only a negative value set with "f" or "speed" brings the
                 ' floats back.
-                MemBiter.Functions.SetFloat(28, c_base + 32 * p, golm + Common.FloatValue)
+                MemBiter.Functions.SetFloat(28, c_base + 32 * p, MemBiter.Functions.GetFloat(28, c_base + 32 * p) + Common.FloatValue)
             Next
         End If
     End Sub

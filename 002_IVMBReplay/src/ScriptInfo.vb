@@ -58,7 +58,7 @@ Public Class ScriptInfo
     End Sub
 
 
-    Public Sub shuffleText()
+    Public Sub showNextTip()
         If SHOW_INFO_TIPS = False Then Exit Sub
         If HIDE_GAME_HUD Then Exit Sub
         If FILE_EDITING_ON Then Exit Sub
@@ -83,7 +83,7 @@ Public Class ScriptInfo
         End If
     End Sub
 
-    Private Sub HelpData_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
+    Private Sub ScriptInfo_KeyDown(sender As Object, e As KeyEventArgs) Handles MyBase.KeyDown
         ' Return shows the next tip at once and Next reloads the file. Neither key counts as user
         ' input.
         If e.Key = Windows.Forms.Keys.Return Then
@@ -95,13 +95,13 @@ Public Class ScriptInfo
         End If
     End Sub
 
-    Private Sub HelpData_Tick(sender As Object, e As EventArgs) Handles MyBase.Tick
+    Private Sub ScriptInfo_Tick(sender As Object, e As EventArgs) Handles MyBase.Tick
         If Game.Mouse.isButtonDown(Windows.Forms.MouseButtons.Left) Or Game.Mouse.isButtonDown(Windows.Forms.MouseButtons.Right) Or Game.Mouse.isButtonDown(Windows.Forms.MouseButtons.Middle) Then LAST_TIME_USER_INPUT = getTimerA()
         If Game.Mouse.Movement.X <> 0 Or Game.Mouse.Movement.Y <> 0 Then LAST_TIME_USER_INPUT = getTimerA()
         ' Tips only run after HINT_TIME ms, 10 s by default, with no key press, mouse button or
         ' mouse movement.
         If LAST_TIME_USER_INPUT < getTimerA() - HINT_TIME Then
-            shuffleText()
+            showNextTip()
         End If
     End Sub
 
