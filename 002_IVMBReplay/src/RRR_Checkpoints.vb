@@ -72,8 +72,7 @@ Module RRR_Checkpoints
    ''' NaN.
    ''' </summary>
    Public Function getAngleBetweenAB(ByVal A As Single, ByVal B As Single, ByVal H As Single) As Single
-        Dim squar As Single = A / B
-        Return Math.Atan(squar)
+        Return Math.Atan(A / B)
     End Function
 
 
@@ -124,7 +123,7 @@ Module RRR_Checkpoints
         End If
 
         Dim objGround As Vector3 = obj.Position.ToGround
-        Dim halfZdim As Single = dim1.Z
+        Dim zDim As Single = dim1.Z
 
 
         Dim objPos As Vector3 = obj.Position
@@ -133,7 +132,7 @@ Module RRR_Checkpoints
 
 
         'correct pos
-        Dim objPOSONTOP As Vector3 = objGround + New Vector3(0, 0, halfZdim)
+        Dim objPOSONTOP As Vector3 = objGround + New Vector3(0, 0, zDim)
 
         'calcs pitch from front and back,  right and left
 
@@ -192,9 +191,9 @@ Module RRR_Checkpoints
         obj.Rotation = New Vector3(da * invert2, db * invert, obj.Rotation.Z)
         obj.Collision = True
         If Game.isKeyPressed(System.Windows.Forms.Keys.LMenu) Then
-            ' objPOSONTOP.Z - objGround.Z equals halfZdim, so this lands halfZdim / 2 above
+            ' objPOSONTOP.Z - objGround.Z equals zDim, so this lands zDim / 2 above
             ' ground. A model 2 tall ends up 1 above ground while left Alt is held.
-            obj.Position = New Vector3(objGround.X, objGround.Y, objGround.Z + (objPOSONTOP.Z - objGround.Z - halfZdim / 2))
+            obj.Position = New Vector3(objGround.X, objGround.Y, objGround.Z + (objPOSONTOP.Z - objGround.Z - zDim / 2))
         Else
             obj.Position = objGround
         End If
@@ -246,12 +245,12 @@ Module RRR_Checkpoints
                 ' next frame back to the current one. Heading is then turned by -90.
                 Dim POS2 As Vector3 = RRR_FileData.readPosFromMemory(1, currentTex + 1)
                 Dim POS1 As Vector3 = RRR_FileData.readPosFromMemory(1, currentTex)
-                Dim POS As Vector3 = Helper.DirectionToRotation(POS1 - POS2)
-                GTA.Native.Function.Call("SET_OBJECT_ROTATION", New Native.Parameter() {mySpot, POS.X, POS.Y, POS.Z})
+                Dim ROT As Vector3 = Helper.DirectionToRotation(POS1 - POS2)
+                GTA.Native.Function.Call("SET_OBJECT_ROTATION", New Native.Parameter() {mySpot, ROT.X, ROT.Y, ROT.Z})
 
-                Dim handheadingPtr As New GTA.Native.Pointer(GetType(Single))
-                GTA.Native.Function.Call("GET_OBJECT_HEADING", New Native.Parameter() {mySpot, handheadingPtr})
-                GTA.Native.Function.Call("SET_OBJECT_HEADING", New Native.Parameter() {mySpot, Single.Parse(Single.Parse(handheadingPtr.Value) - 90.0)})
+                Dim headingPtr As New GTA.Native.Pointer(GetType(Single))
+                GTA.Native.Function.Call("GET_OBJECT_HEADING", New Native.Parameter() {mySpot, headingPtr})
+                GTA.Native.Function.Call("SET_OBJECT_HEADING", New Native.Parameter() {mySpot, Single.Parse(Single.Parse(headingPtr.Value) - 90.0)})
                 ' Grounding replaces the X and Y rotation and keeps the heading just set.
                 groundObject(0, mySpot)
 
@@ -468,15 +467,15 @@ Module RRR_Checkpoints
                                 dirB.X = Math.Abs(dirB.X)
                                 Dim dirC As Vector3 = Helper.DirectionToRotation(thisLoc - preLocN)
                                 dirC.X = dirC.X
-                                Dim anglegg As Single
-                                Dim anglein As Single
-                                anglegg = Helper.RadianToDegree((Common.angleBetween(New Vector3(0, 0, 0), dirB)))
-                                anglein = Helper.RadianToDegree((Common.angleBetween(dirC, dirB)))
+                                Dim curveAngle As Single
+                                Dim turnAngle As Single
+                                curveAngle = Helper.RadianToDegree((Common.angleBetween(New Vector3(0, 0, 0), dirB)))
+                                turnAngle = Helper.RadianToDegree((Common.angleBetween(dirC, dirB)))
 
                                 ' A turn is recorded only when it lies more than 50 from the last
                                 ' accepted turn. lastLoc is updated only here, not by braking
                                 ' points.
-                                If Math.Abs(anglegg) >= RRR_Common.DANGEROUS_CURVE_ANGLE And (lastLoc.DistanceTo(thisLoc) > 50) And anglein > 70 Then
+                                If Math.Abs(curveAngle) >= RRR_Common.DANGEROUS_CURVE_ANGLE And (lastLoc.DistanceTo(thisLoc) > 50) And turnAngle > 70 Then
 
                                     RRR_Common.RRR_DANGEROUS_CURVES.Add(preLoc)
                                     RRR_Common.RRR_ULTRA_DANGEROUS_CURVES.Add(thisLoc)
@@ -524,15 +523,15 @@ Module RRR_Checkpoints
 
 
         ' Each recording id owns a 16-byte pool entry. The field at +0xC must be nonzero before
-        ' the others are read, +0x4 holds the frame count, and +0x8 divided by 32 is taken as the
+        ' the others are read, +0x4 holds the recording pointer, and +0x8 divided by 32 is taken as the
         ' frame total, so 6400 gives 200 frames.
-        Dim ptr2 As Integer = MemBiter.Functions.GetInt(Integer.Parse(id) * &H10 + &HC, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr)
-        If ptr2 = 0 Then
+        Dim status As Integer = MemBiter.Functions.GetInt(id * &H10 + &HC, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr)
+        If status = 0 Then
             Exit Sub
         End If
-        Dim FrameCount As Integer = MemBiter.Functions.GetInt(Integer.Parse(id) * &H10 + &H4, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr)
+        Dim currentPtr As Integer = MemBiter.Functions.GetInt(id * &H10 + &H4, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr)
 
-        Dim TotFrames As Integer = MemBiter.Functions.GetInt(Integer.Parse(id) * &H10 + &H8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) / 32
+        Dim TotFrames As Integer = MemBiter.Functions.GetInt(id * &H10 + &H8, MemBiter.Functions.getBase2() + CarrecInOut.PoolPtr) / 32
 
         If Native.Function.Call(Of Boolean)("HAS_CAR_RECORDING_BEEN_LOADED", New Native.Parameter() {id}) = True Then
             Dim POS3 As Vector3 = RRR_FileData.readPosFromMemory(id, RRR_Common.PLAYERS_POS)

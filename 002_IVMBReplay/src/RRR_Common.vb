@@ -108,7 +108,7 @@ Module RRR_Common
     ''' These fields follow the methods only in placement; module members are visible everywhere
     ''' regardless of declaration order.
     ''' </summary>
-    Public aRROWS As Collections.ObjectModel.Collection(Of GTA.Object)
+    Public ARROWS As Collections.ObjectModel.Collection(Of GTA.Object)
     Public ARROW As GTA.Object
 
 End Module

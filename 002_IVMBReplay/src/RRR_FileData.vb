@@ -41,20 +41,20 @@ Module RRR_FileData
         If e.Count < 2 Then
             Return False
         End If
-        Dim RRR, LoadedRRR, pos, status As Integer
-        If Not Integer.TryParse(e(0), RRR) Or Not Integer.TryParse(e(1), pos) Then
+        Dim RRR, LoadedRRR, slot, status As Integer
+        If Not Integer.TryParse(e(0), RRR) Or Not Integer.TryParse(e(1), slot) Then
             Return False
         End If
-        If pos < 1 Or pos > 50 Then
+        If slot < 1 Or slot > 50 Then
             Return False
         End If
 
         ' Each slot takes 16 bytes of the table at getBase2 + PoolPtr. Offset +4 holds the
         ' recording pointer, +8 its size in bytes and +C its status. For slot 3 the status sits at
         ' 3*16+12 = 60. A status above 1 counts as busy, and the load is refused.
-        status = Functions.GetInt(pos * 16 + 12, Functions.getBase2 + PoolPtr)
+        status = Functions.GetInt(slot * 16 + 12, Functions.getBase2 + PoolPtr)
         If status > 1 Then
-            GTA.Game.Console.Print("Wait until playback is finished. Code: " & pos & " : " & status)
+            GTA.Game.Console.Print("Wait until playback is finished. Code: " & slot & " : " & status)
 
 
             Return 0
@@ -80,13 +80,13 @@ Module RRR_FileData
 
         ' A nonzero pointer at +4 means the slot still holds a recording, and clearRecMem must
         ' zero it first.
-        Dim lst As Integer = Functions.GetInt((Integer.Parse(pos) * 16) + &H4, Functions.getBase2 + PoolPtr)
-        If lst <> 0 Then
+        Dim currentPtr As Integer = Functions.GetInt(slot * 16 + &H4, Functions.getBase2 + PoolPtr)
+        If currentPtr <> 0 Then
             GTA.Game.Console.Print("Clear slot before loading another file.")
             showInfo("Clear slot before loading another file.", False, 5000)
             Return 0
         End If
-        If InterCom.BOTS.Count > 0 Then PATH_FILE(pos) = fname
+        If InterCom.BOTS.Count > 0 Then PATH_FILE(slot) = fname
         LoadedRRR = loadRRR(RRR)
         If LoadedRRR = 0 Then
             GTA.Game.Console.Print("Invalid file size or file corrupted")
@@ -94,30 +94,30 @@ Module RRR_FileData
         End If
 
 
-        If Functions.checkNull(pos) = 0 Then
-            Functions.releaseRRRPointer(pos)
+        If Functions.checkNull(slot) = 0 Then
+            Functions.releaseRRRPointer(slot)
         End If
 
-        Dim CurPtr As Integer = Functions.getPtrEmptyRecording(pos, CarrecInOut.record.Count)
+        Dim CurPtr As Integer = Functions.getPtrEmptyRecording(slot, CarrecInOut.record.Count)
         GTA.Game.Console.Print("Trying with size: " & LoadedRRR)
 
 
         ' Pointer and size are written before the status. The readers below check the status
         ' before trusting the pointer, so they only see status 1 once both are set. The size is 32
         ' bytes per point, e.g. 500 points give 16000.
-        Functions.SetInt(Int32.Parse(pos) * 16 + &H4, Functions.getBase2 + PoolPtr, CurPtr)
-        Functions.SetInt(Int32.Parse(pos) * 16 + &H8, Functions.getBase2 + PoolPtr, CarrecInOut.record.Count * 32)
-        Functions.SetInt(Int32.Parse(pos) * 16 + &HC, Functions.getBase2 + PoolPtr, 1)
-        loadRRRToMemory(pos)
+        Functions.SetInt(slot * 16 + &H4, Functions.getBase2 + PoolPtr, CurPtr)
+        Functions.SetInt(slot * 16 + &H8, Functions.getBase2 + PoolPtr, CarrecInOut.record.Count * 32)
+        Functions.SetInt(slot * 16 + &HC, Functions.getBase2 + PoolPtr, 1)
+        loadRRRToMemory(slot)
         ' These reads rely on the status just set to 1; the readers return zero values for any
         ' other status.
-        CHECKPOINT_PT = readPosFromMemory(Integer.Parse(pos), 0)
+        CHECKPOINT_PT = readPosFromMemory(slot, 0)
         checkDangerousCurves(e)
-        RRRBot.NEW_RRR_LIST(Integer.Parse(pos)).TOTAL_TIME = readTimeFromMemory(Integer.Parse(pos), CarrecInOut.record.Count - 1)
+        RRRBot.NEW_RRR_LIST(slot).TOTAL_TIME = readTimeFromMemory(slot, CarrecInOut.record.Count - 1)
 
         GTA.Game.Console.Print("Succesfully written RRR to RAM")
         ' The summed distance is divided by 1000 to give the kilometre figure.
-        GTA.Game.Console.Print("Track has length of : " & getTotalDistance(pos) / 1000 & " kilometers")
+        GTA.Game.Console.Print("Track has length of : " & getTotalDistance(slot) / 1000 & " kilometers")
         GTA.Game.Console.Print("Track has " & RRR_DANGEROUS_CURVES.Count & " slow curves.")
         Return 1
     End Function
@@ -201,10 +201,10 @@ Module RRR_FileData
             End If
         Next
         '==================== CLEAR ALL LEFTOVER PEDS ======================
-        Dim pedPool2 As Ped()
-        pedPool2 = World.GetAllPeds
+        Dim pedPool As Ped()
+        pedPool = World.GetAllPeds
 
-        For Each p As Ped In pedPool2
+        For Each p As Ped In pedPool
             If Game.Exists(p) And p <> Game.LocalPlayer.Character AndAlso (p.isRequiredForMission = False Or delAll = True) Then
                 p.Delete()
             End If
@@ -225,9 +225,9 @@ Module RRR_FileData
                 ' MAX_LINES 2.
                 MAX_LINES = words.Length - 1
                 If s.Contains(vbLf) Then
-                    Dim words2 = s.Split(vbLf)
-                    If words2.Length > 0 Then
-                        For Each line As String In words2
+                    Dim lines = s.Split(vbLf)
+                    If lines.Length > 0 Then
+                        For Each line As String In lines
                             ' A line such as {background:true} sets GTAMenu.LONG_BACK instead of
                             ' being shown. A value that does not parse as Boolean leaves it
                             ' unchanged.
@@ -251,11 +251,11 @@ Module RRR_FileData
                 End If
             ElseIf s.Contains(vbCrLf) Or s.Contains(vbLf) Then
                 Dim words = s.Split(New Char() {vbLf}, StringSplitOptions.RemoveEmptyEntries)
-                Dim words2 = s.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+                Dim lines = s.Split(New String() {vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
                 ' MAX_LINES is the count of nonempty LF-separated lines minus one.
                 ' TXT_DISPLAIMER_LINES gets no lines on this path.
                 MAX_LINES = words.Length - 1
-                If words2.Length > 0 Then
+                If lines.Length > 0 Then
                 End If
                 s = TXT_DISCLAIMER.Replace(vbCrLf, "~n~")
                 s = TXT_DISCLAIMER.Replace(vbLf, "~n~")
@@ -272,11 +272,11 @@ Module RRR_FileData
     ''' </summary>
     Public Sub clearRecMem(Optional ByVal force As Boolean = False, Optional ByVal ID As Integer = 1)
         If ID > 50 Or ID < 1 Then showInfo("We use only first 50 slots.", 0, 5000) : Exit Sub
-        If (Functions.GetInt(Integer.Parse(ID) * 16 + &HC, Functions.getBase2 + PoolPtr) > 1) And Not force Then showInfo("Cannot clear current slot because it's used by another vehicle.", 0, 5000) : Exit Sub
+        If (Functions.GetInt(ID * 16 + &HC, Functions.getBase2 + PoolPtr) > 1) And Not force Then showInfo("Cannot clear current slot because it's used by another vehicle.", 0, 5000) : Exit Sub
         'cleaning 3 memory addresses to remove the meomry ispace
-        Functions.SetInt(Integer.Parse(ID) * 16 + &H4, Functions.getBase2 + PoolPtr, 0)
-        Functions.SetInt(Integer.Parse(ID) * 16 + &H8, Functions.getBase2 + PoolPtr, 0)
-        Functions.SetInt(Integer.Parse(ID) * 16 + &HC, Functions.getBase2 + PoolPtr, 0)
+        Functions.SetInt(ID * 16 + &H4, Functions.getBase2 + PoolPtr, 0)
+        Functions.SetInt(ID * 16 + &H8, Functions.getBase2 + PoolPtr, 0)
+        Functions.SetInt(ID * 16 + &HC, Functions.getBase2 + PoolPtr, 0)
         Game.LocalPlayer.Character.Task.ClearAll()
         loadedRecAddresses.Clear()
     End Sub
@@ -553,10 +553,10 @@ Module RRR_FileData
         Dim ptr As Integer = MemBiter.Functions.getAddressofRecording(VR)
         loadedRecAddresses.Add(ptr)
         GTA.Game.Console.Print("Addrs: " & MemBiter.Functions.getAddressofRecording(VR))
-        Functions.SetInt(Int32.Parse(RRR_SLOT) * 16 + &H4, Functions.getBase2 + PoolPtr, MemBiter.Functions.getAddressofRecording(VR))
-        Functions.SetInt(Int32.Parse(RRR_SLOT) * 16 + &H8, Functions.getBase2 + PoolPtr, (VR.Length) * 32)
+        Functions.SetInt(RRR_SLOT * 16 + &H4, Functions.getBase2 + PoolPtr, MemBiter.Functions.getAddressofRecording(VR))
+        Functions.SetInt(RRR_SLOT * 16 + &H8, Functions.getBase2 + PoolPtr, (VR.Length) * 32)
         ' Status 1 is written last, after pointer and size, as in loadRRRFromFile.
-        Functions.SetInt(Int32.Parse(RRR_SLOT) * 16 + &HC, Functions.getBase2 + PoolPtr, 1)
+        Functions.SetInt(RRR_SLOT * 16 + &HC, Functions.getBase2 + PoolPtr, 1)
 
     End Sub
 
@@ -574,8 +574,7 @@ Module RRR_FileData
             Dim currentPtr As Integer = Functions.GetInt(ID * 16 + &H4, Functions.getBase2 + PoolPtr)
             If currentPtr = 0 Then Return 0
 
-            Dim res As Integer = Functions.GetInt(32 * Pt + 0, currentPtr)
-            result = res
+            result = Functions.GetInt(32 * Pt + 0, currentPtr)
             Return result
         End If
         Return result

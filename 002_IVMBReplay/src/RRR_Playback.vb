@@ -1,5 +1,5 @@
 Imports GTA
-Module RRR_Playbackvb
+Module RRR_Playback
     ''' <summary>
     ''' Flips the shared pause flag first, then pauses or resumes every bot car to match the new
     ''' value.
