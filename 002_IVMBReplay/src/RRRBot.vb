@@ -235,19 +235,17 @@ NextBot:
     ''' Water is checked before the upside-down test, so a flipped car in water counts as Drowning.
     ''' A vehicle that no longer exists reports None, not Lost.
     ''' </summary>
-    Function botCheckExistance(ByVal iw As GTA.Vehicle) As BotState
-        If GTA.Game.Exists(iw) Then
-            If GTA.Native.Function.Call(Of Boolean)("IS_CAR_IN_WATER", iw) Then Return BotState.Drowning
-            If GTA.Native.Function.Call(Of Boolean)("IS_CAR_UPSIDEDOWN", iw) Then Return BotState.Stuck
-            Dim x As GTA.Ped
-            Dim val2 = iw.GetPedOnSeat(GTA.VehicleSeat.Driver)
-            x = val2
-            If GTA.Game.Exists(val2) Then
+    Function botCheckExistance(ByVal veh As GTA.Vehicle) As BotState
+        If GTA.Game.Exists(veh) Then
+            If GTA.Native.Function.Call(Of Boolean)("IS_CAR_IN_WATER", veh) Then Return BotState.Drowning
+            If GTA.Native.Function.Call(Of Boolean)("IS_CAR_UPSIDEDOWN", veh) Then Return BotState.Stuck
+            Dim driver As GTA.Ped = veh.GetPedOnSeat(GTA.VehicleSeat.Driver)
+            If GTA.Game.Exists(driver) Then
                 ' The driver is kept seated in a flipped car. Otherwise he could leave it, and the
                 ' car would then report Lost.
-                GTA.Native.Function.Call("SET_CHAR_GET_OUT_UPSIDE_DOWN_CAR", x, False)
-                If x.isInWater Then Return BotState.Drowning
-                If x.isDead Then Return BotState.Dead
+                GTA.Native.Function.Call("SET_CHAR_GET_OUT_UPSIDE_DOWN_CAR", driver, False)
+                If driver.isInWater Then Return BotState.Drowning
+                If driver.isDead Then Return BotState.Dead
                 Return BotState.None
             Else
                 ' A car with no driver on the driver's seat is Lost.
@@ -269,10 +267,10 @@ NextBot:
                     ' every bot gets the same values. They are written on every pass, before any
                     ' of the checks below can skip the bot.
                     If .Model.isCar Then
-                        SetFloat(&H1548, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
-                        SetFloat(&H16B8, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
-                        SetFloat(&H1828, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
-                        SetFloat(&H1998, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
+                        SetFloat(CVehicle.EntityOffset.Wheel0Friction, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
+                        SetFloat(CVehicle.EntityOffset.Wheel1Friction, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
+                        SetFloat(CVehicle.EntityOffset.Wheel2Friction, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
+                        SetFloat(CVehicle.EntityOffset.Wheel3Friction, vehAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
                     End If
                 End With
                 ' A bot without a recording ID is skipped.
@@ -299,9 +297,7 @@ NextBot:
                         val.Rotation = New GTA.Vector3(0, 0, 0)
                         updateVehicleRotationWithMatrix(val, BOT_RRR_ID(x))
                         BOT_SHOULD_RLD(x) = True
-                        Dim bot As GTA.Ped
-                        Dim val2 = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
-                        bot = val2
+                        Dim bot As GTA.Ped = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
                         If bot IsNot Nothing AndAlso GTA.Game.Exists(val) Then
                             bot.Health = 1000
                         End If
@@ -313,18 +309,13 @@ NextBot:
                         val.EngineRunning = True
                         updateVehicleRotationWithMatrix(val, BOT_RRR_ID(x))
                         BOT_SHOULD_RLD(x) = True
-                        Dim bot As GTA.Ped
-                        Dim val2 = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
-                        bot = val2
                     ElseIf carstate = BotState.Stuck Then
                         BOT_CURRENT_THOUGHTS(x).mindset = BotThoughts.isRespawning
                         BOT_CURRENT_THOUGHTS(x).mindval = "Stuck"
                         BOT_CURRENT_PT(x) = 0
                         val.EngineRunning = True
                         BOT_SHOULD_RLD(x) = True
-                        Dim bot As GTA.Ped
-                        Dim val2 = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
-                        bot = val2
+                        Dim bot As GTA.Ped = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
                         If (bot IsNot Nothing) Then
                             If GTA.Game.Exists(val) Then
                                 bot.Health = 1000
@@ -334,8 +325,7 @@ NextBot:
                         If BOT_SHOULD_RLD(x) = True Then
                             reloadBot(x)
                         Else
-                            Dim val2 = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
-                            Dim bot As GTA.Ped = val2
+                            Dim bot As GTA.Ped = val.GetPedOnSeat(GTA.VehicleSeat.Driver)
                             If bot Is Nothing Then GoTo NextBot
                             If Not GTA.Game.Exists(bot) Then GoTo NextBot
                             ' An AI-driven bot whose playback has stopped is flagged and reloaded
@@ -347,16 +337,15 @@ NextBot:
                             End If
                             If BOT_RRR_ID(x) > 0 Then
                                 ' A player hit is counted only when the player's car is within 2
-                                ' units, the pointer at &H154 in the bot's vehicle equals the
-                                ' player's vehicle address, and the byte at &H150 is non-zero.
+                                ' units, the bot's LastCollidedEntity equals the player's vehicle
+                                ' address, and its HasCollidedWithAnything byte is non-zero.
                                 If val.Position.DistanceTo(GTA.Game.LocalPlayer.Character.Position) < 2 AndAlso GTA.Game.LocalPlayer.Character.isSittingInVehicle Then
                                     If GTA.Game.LocalPlayer.Character.Position.DistanceTo(val.Position) < 10 Then
                                         Dim playerCarAddr As GTA.base.iAddressableObject = GTA.Game.LocalPlayer.Character.CurrentVehicle
-                                        Dim IntCar As Integer = GetInt(&H154, vehAddr.MemoryAddress)
-                                        Dim IntPlayerCar As Integer = playerCarAddr.MemoryAddress
-                                        Dim isOccupied As Boolean = GetByte(&H150, vehAddr.MemoryAddress)
-                                        If IntCar = IntPlayerCar And isOccupied Then
-                                            Dim x_speed = val.Speed
+                                        Dim lastCollidedCar As Integer = GetInt(CEntity.EntityOffset.LastCollidedEntity, vehAddr.MemoryAddress)
+                                        Dim playerCarAddress As Integer = playerCarAddr.MemoryAddress
+                                        Dim hasCollided As Boolean = GetByte(CEntity.EntityOffset.HasCollidedWithAnything, vehAddr.MemoryAddress)
+                                        If lastCollidedCar = playerCarAddress And hasCollided Then
 
                                             BOT_CURRENT_THOUGHTS(x).mindset = BotThoughts.hitByPlayer
                                             BOT_CURRENT_THOUGHTS(x).mindval = ""
@@ -432,17 +421,16 @@ SetRL:
                                 If val.Speed > 50 And val.Speed < 80 Then INC_COUNT = 30
                                 If val.Speed > 80 Then INC_COUNT = 50
                                 If BOT_CURRENT_PT(x) + INC_COUNT < botCountIncFile And BOT_AI(x) Then
-                                    Dim veh3 As GTA.base.iAddressableObject = val
-                                    Dim slope As Single = GetFloat(&H768, veh3.MemoryAddress)
+                                    Dim frictionAmount As Single = GetFloat(CVehicle.EntityOffset.CurrentFrictionAmount, vehAddr.MemoryAddress)
                                     Dim cPosAhead = readPosFromMemory(botID, BOT_CURRENT_PT(x) + INC_COUNT)
                                     Dim PosCheckForDangerousCurveCheck = val.GetOffset(cPosAhead)
                                     Dim nextBreak = readBreakFromMemory(botID, BOT_CURRENT_PT(x) + INC_COUNT)
                                     Dim inDngr = botIsInDangerZone(x)
                                     ' Any one of these slows an AI bot: a braking flag at the
-                                    ' look-ahead point, the value at &H768 above 0.25, the
+                                    ' look-ahead point, frictionAmount above 0.25, the
                                     ' look-ahead point more than 10 units to the side, or a danger
                                     ' zone.
-                                    If nextBreak > 0 Or slope > 0.25 Or Math.Abs(PosCheckForDangerousCurveCheck.X) > 10 Or inDngr Then
+                                    If nextBreak > 0 Or frictionAmount > 0.25 Or Math.Abs(PosCheckForDangerousCurveCheck.X) > 10 Or inDngr Then
                                         If inDngr = True Then
                                             BOT_CURRENT_THOUGHTS(x).mindset = BotThoughts.ThinksDangerousCurveIsAhead
                                             BOT_CURRENT_THOUGHTS(x).mindval = BOT_CURRENT_DNGR_ZONE(x)
@@ -482,10 +470,10 @@ SetRL:
                                                 BOT_CURRENT_THOUGHTS(x).mindset = BotThoughts.EnteredDangerousCurve
                                                 BOT_CURRENT_THOUGHTS(x).mindval = BOT_CURRENT_DNGR_ZONE(x)
                                             End If
-                                            ' The same &H768 value also triggers the high-friction
+                                            ' frictionAmount also triggers the high-friction
                                             ' slow-down at a lower limit (0.2). Because this check
                                             ' comes last, it overrides the curve speeds.
-                                            If slope > 0.2 Then
+                                            If frictionAmount > 0.2 Then
                                                 GTA.Native.Function.Call("SET_PLAYBACK_SPEED", val, SPEED_FIX_ANY_HIGH_FRICTION / 100 * BOT_MULTIPLIERS(x))
                                                 BOT_TIMER(x) = getTimerA() + 2000
                                                 BOT_STATE(x) = 1

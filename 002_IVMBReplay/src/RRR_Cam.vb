@@ -71,10 +71,8 @@ Module RRR_Cam
         If BOTS(0).REC_POS.Count > BOTS(0).REC_CURRENT(0) Then
             'get movements
 
-            Dim cam_angle_X As Single = 10
-            Dim cam_angle_Y As Single = 10
-            Dim newVector As New Vector3
-            Dim tempPos As New Vector3 With {.X = EDITED_POS.X, .Y = EDITED_POS.Y, .Z = EDITED_POS.Z}
+            Dim step_divisor_X As Single = 10
+            Dim step_divisor_Y As Single = 10
             Dim p As PointF = Game.Mouse.Movement
             Dim camHead As Single = Game.CurrentCamera.Heading
             Dim camDirection As Vector3 = Helper.HeadingToDirection(camHead)
@@ -84,7 +82,7 @@ Module RRR_Cam
             If EDITING_ADD_NEW = False Then
                 EDITING_ADD_NEW = True
                 camDirection = Helper.HeadingToDirection(camHead)
-                cam_angle_X = 20 / (100 * 0.1)
+                step_divisor_X = 20 / (100 * 0.1)
                 EDITED_POS = (BOTS(0).TARGETPOS(0) + camDirection)
                 Game.DisplayText("ADDING DATA")
             End If
@@ -100,33 +98,33 @@ Module RRR_Cam
             ' 90, left toward heading + 90.
             If p.X > 0 Then
                 camDirection = Helper.HeadingToDirection(camHead - 90)
-                cam_angle_X = 20 / (100 * Math.Abs(p.X))
+                step_divisor_X = 20 / (100 * Math.Abs(p.X))
             ElseIf p.X < 0 Then
                 camDirection = Helper.HeadingToDirection(camHead + 90)
-                cam_angle_X = 20 / (100 * Math.Abs(p.X))
+                step_divisor_X = 20 / (100 * Math.Abs(p.X))
             Else
                 ' With no movement the vector is zero, so the divisor is never computed from a
                 ' zero.
                 camDirection = New Vector3(0, 0, 0)
             End If
 
-            camDirection = camDirection / cam_angle_X
+            camDirection = camDirection / step_divisor_X
             EDITED_POS += camDirection
 
 
-            cam_angle_Y = 10
+            step_divisor_Y = 10
             ' Same scaling for vertical movement: positive Y moves backward, negative Y forward.
             If p.Y > 0 Then
                 camDirection = Helper.HeadingToDirection(camHead - 180)
-                cam_angle_Y = 20 / (100 * Math.Abs(p.Y))
+                step_divisor_Y = 20 / (100 * Math.Abs(p.Y))
             ElseIf p.Y < 0 Then
                 camDirection = Helper.HeadingToDirection(camHead)
-                cam_angle_Y = 20 / (100 * Math.Abs(p.Y))
+                step_divisor_Y = 20 / (100 * Math.Abs(p.Y))
             Else
                 camDirection = New Vector3(0, 0, 0)
             End If
 
-            camDirection = camDirection / cam_angle_Y
+            camDirection = camDirection / step_divisor_Y
             EDITED_POS += camDirection
             Native.Function.Call("DRAW_CHECKPOINT", EDITED_POS.X, EDITED_POS.Y, EDITED_POS.Z, 2.3, 100, 30, 255)
 
@@ -150,14 +148,14 @@ Module RRR_Cam
                         Dim countTo As Integer = RRR_FileData.getTotalRecCount(RRR_Common.RRR_SLOT)
 
                         If RRR_Common.CAM_PATH_POSITIONS(startFrom) + 10 < countTo Then
-                            Dim tempCamDirection As Vector3 = RRR_FileData.readPosFromMemory(RRR_Common.RRR_SLOT, RRR_Common.CAM_PATH_POSITIONS(startFrom) + 10)
+                            Dim tempCamTarget As Vector3 = RRR_FileData.readPosFromMemory(RRR_Common.RRR_SLOT, RRR_Common.CAM_PATH_POSITIONS(startFrom) + 10)
                             tempCamPos.Z = tempCamPos.Z + 10
 
                             RRR_Common.WEB_CAM.Position = tempCamPos
                             ' Any earlier aim is cleared before the new one; IS_POINTED records
                             ' that the camera is now aimed.
                             Native.Function.Call("UNPOINT_CAM", WEB_CAM)
-                            Native.Function.Call("POINT_CAM_AT_COORD", WEB_CAM, tempCamDirection.X, tempCamDirection.Y, tempCamDirection.Z)
+                            Native.Function.Call("POINT_CAM_AT_COORD", WEB_CAM, tempCamTarget.X, tempCamTarget.Y, tempCamTarget.Z)
                             RRR_Common.IS_POINTED = True
                             DrawHUD.showInfo("Warped", False, 5000)
                         End If

@@ -24,10 +24,9 @@ Module RRR_CreateAndReload
 
         is_loading_new_bot = True
 
-        Dim iProofing As GTA.base.iHandleObject
         Dim newPosition As Vector3
         Dim BOT_ID As Integer
-        Dim CarModel As Model
+        Dim PedModel As Model
         Dim DriverPed As Ped
         Dim thisPed As Ped
         Dim sCarComponents As String
@@ -35,7 +34,7 @@ Module RRR_CreateAndReload
         Dim iC As Integer
         Dim i As Integer
         Dim PedComponents() As String
-        Dim CarIncremental As GTA.base.iAddressableObject
+        Dim newCarAddr As GTA.base.iAddressableObject
 
         Dim Pt5 As Vector3
         Dim CurPt As Vector3
@@ -68,7 +67,6 @@ Module RRR_CreateAndReload
                 newCar.Heading = Game.LocalPlayer.Character.CurrentVehicle.Heading
             End If
 
-            iProofing = newCar
 
             If Native.Function.Call(Of Boolean)("HAS_CAR_RECORDING_BEEN_LOADED", ID) Then
                 updateVehicleRotationWithMatrix(newCar, ID)
@@ -135,11 +133,11 @@ Module RRR_CreateAndReload
 
 
                 Game.Console.Print("trying to create ped with hash : " & BOT_MODELS(BOT_ID))
-                CarModel = New Model(BOT_MODELS(BOT_ID))
+                PedModel = New Model(BOT_MODELS(BOT_ID))
 
                 ' A driver already in the seat is kept. If BOT_MODELS is not a ped model, a driver
                 ' of the default model is seated instead.
-                If CarModel.isPed Then
+                If PedModel.isPed Then
                     If Not Game.Exists(newCar.GetPedOnSeat(VehicleSeat.Driver)) Then
                         newCar.CreatePedOnSeat(VehicleSeat.Driver, BOT_MODELS(BOT_ID))
                     End If
@@ -255,15 +253,15 @@ Module RRR_CreateAndReload
                         Native.Function.Call("PAUSE_PLAYBACK_RECORDED_CAR", newCar)
 
 
-                        CarIncremental = newCar
+                        newCarAddr = newCar
 
                         ' The friction values are written into the vehicle's memory at fixed
                         ' offsets, as front and rear pairs. This is done for cars only, not bikes.
                         If newCar.Model.isCar Then
-                            SetFloat(&H1548, CarIncremental.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
-                            SetFloat(&H16B8, CarIncremental.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
-                            SetFloat(&H1828, CarIncremental.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
-                            SetFloat(&H1998, CarIncremental.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
+                            SetFloat(CVehicle.EntityOffset.Wheel0Friction, newCarAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
+                            SetFloat(CVehicle.EntityOffset.Wheel1Friction, newCarAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
+                            SetFloat(CVehicle.EntityOffset.Wheel2Friction, newCarAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_FRONT_FIX)
+                            SetFloat(CVehicle.EntityOffset.Wheel3Friction, newCarAddr.MemoryAddress, InterCom.BOTS(0).FRICTION_REAR_FIX)
                         End If
 
                         RRRBot.IS_PAUSED = True
@@ -323,58 +321,57 @@ Module RRR_CreateAndReload
         Next
     End Sub
 
-    Public Sub updateVehicleRotationWithMatrix(ByVal vh As Vehicle, ByVal vl As Integer)
+    Public Sub updateVehicleRotationWithMatrix(ByVal vh As Vehicle, ByVal ID As Integer)
         If Not Game.Exists(vh) Then Exit Sub
 
 
-        Dim addressProof As GTA.base.iAddressableObject
-        Dim nReading As Integer
-        Dim memLine As Integer
+        Dim vehAddr As GTA.base.iAddressableObject
+        Dim nStatus As Integer
+        Dim matrixAddr As Integer
 
-        addressProof = vh
+        vehAddr = vh
         ' Rotation is zeroed before the matrix rows are overwritten from recording point 0.
         vh.Rotation = New Vector3(0, 0, 0)
 
         ' Reads an address held at offset 32 of the vehicle. The right vector is written at bytes
         ' 0 to 8 and the up vector at bytes 16 to 24, and the fourth float of each row is
         ' untouched.
-        memLine = GetInt(32, addressProof.MemoryAddress)
+        matrixAddr = GetInt(32, vehAddr.MemoryAddress)
 
-        nReading = getRecStatus(vl)
+        nStatus = getRecStatus(ID)
 
         ' A status of 0 or above 100 is treated as unreadable, and the car is left unmoved.
-        If nReading = 0 Or nReading > 100 Then
-            Game.Console.Print("Error reading Rec " & vl & " from memory")
+        If nStatus = 0 Or nStatus > 100 Then
+            Game.Console.Print("Error reading Rec " & ID & " from memory")
             Exit Sub
         End If
 
 
-        Dim matrixByte As New Matrix
         Dim nRight As Vector3
         Dim nUp As Vector3
 
-        nRight = readRotRightFromMemory(vl, 0)
-        nUp = readRotTopFromMemory(vl, 0)
+        nRight = readRotRightFromMemory(ID, 0)
+        nUp = readRotTopFromMemory(ID, 0)
         For i As Integer = 0 To 1
-            SetFloat(0, memLine, nRight.X) 'Right
-            SetFloat(4, memLine, nRight.Y) 'Right
-            SetFloat(8, memLine, nRight.Z) 'Right
-            SetFloat(16, memLine, nUp.X) 'Up
-            SetFloat(20, memLine, nUp.Y) 'Up
-            SetFloat(24, memLine, nUp.Z) 'Up
+            SetFloat(0, matrixAddr, nRight.X) 'Right
+            SetFloat(4, matrixAddr, nRight.Y) 'Right
+            SetFloat(8, matrixAddr, nRight.Z) 'Right
+            SetFloat(16, matrixAddr, nUp.X) 'Up
+            SetFloat(20, matrixAddr, nUp.Y) 'Up
+            SetFloat(24, matrixAddr, nUp.Z) 'Up
 
         Next
 
 
         'Reposition the car also
-        Dim nPos As Vector3 = readPosFromMemory(vl, 0)
+        Dim nPos As Vector3 = readPosFromMemory(ID, 0)
 
         ' If point 0 reads as the origin, neither position is applied. Otherwise the car ends at
         ' point 5, and the console line shows point 0.
         If nPos = New Vector3(0, 0, 0) Then Exit Sub
         vh.Position = nPos
-        Game.Console.Print("Repositioning car to record " & vl & " : " & vh.Position.ToString)
-        vh.Position = readPosFromMemory(vl, 5)
+        Game.Console.Print("Repositioning car to record " & ID & " : " & vh.Position.ToString)
+        vh.Position = readPosFromMemory(ID, 5)
 
 
     End Sub
@@ -446,21 +443,19 @@ Module RRR_CreateAndReload
             Exit Sub
         End If
 
-        Dim Status As Boolean = False
         Dim mPt As Integer
         Dim recPos As Vector3
         Dim RecLastPos As Vector3
-        Dim sPos As Ped
+        Dim sPed As Ped
         Dim rPos As Single
         If Native.Function.Call(Of Boolean)("HAS_CAR_RECORDING_BEEN_LOADED", BOT_RRR_ID(Id)) Then
 
-            sPos = RRRBot.REC_CAR2(Id).GetPedOnSeat(VehicleSeat.Driver)
+            sPed = RRRBot.REC_CAR2(Id).GetPedOnSeat(VehicleSeat.Driver)
 
-            If Not Game.Exists(sPos) Then
+            If Not Game.Exists(sPed) Then
                 Exit Sub
             End If
 
-            Status = True
 
             mPt = getTotalRecCount(BOT_RRR_ID(Id))
             recPos = RRR_FileData.readPosFromMemory(BOT_RRR_ID(Id), 0)
@@ -524,7 +519,7 @@ Module RRR_CreateAndReload
     End Sub
 
     Public Sub reloadListNow()
-        Dim Statuses As Boolean = False
+        Dim anyWaiting As Boolean = False
         Dim cintTotal As Integer = 0
         ' Nothing is reloaded while createBotAndPlay is still building a bot.
         If is_loading_new_bot Then
@@ -545,7 +540,7 @@ Module RRR_CreateAndReload
                                     ' once. Stopped playback after that is left alone, and the
                                     ' whole queue is cleared after the loop.
                                     If BOT_STATE(pid) = 871 Then
-                                        Statuses = True
+                                        anyWaiting = True
                                         BOT_SHOULD_RLD(pid) = False
                                         DrawHUD.showInfo("Waiting for reload...", False, 5000)
                                     Else
@@ -569,7 +564,7 @@ Module RRR_CreateAndReload
 
             ' The queue is cleared only when at least one bot was in state 871. Otherwise every
             ' entry stays queued for the next call.
-            If Statuses Then
+            If anyWaiting Then
                 reloadList.Clear()
             End If
         End If
