@@ -63,7 +63,6 @@ Public Class CarrecInOut
         If target = 0 Then Return False
         Try
 
-            Dim TBoffset As Integer = 0
             Dim i As Integer = 0
 
 
@@ -129,8 +128,6 @@ Public Class CarrecInOut
 
         Game.Console.Print("Trying to load record " + fl)
 
-        Dim i As Integer
-
         ' The bot is released and its drivers cleared before any check, so a failed load still
         ' leaves it reset.
         InterCom.BOTS(0).Release()
@@ -172,12 +169,10 @@ Public Class CarrecInOut
 
         Game.Console.Print("File size:: " & B.Length)
 
-        Dim oldTime As UInteger = 0
         ' Reads whole frames only. writeRRR adds one trailing byte, so a 2-frame file is 65 bytes
         ' and frames at 0 and 32 are read, as they are from a 64-byte file without that byte.
         While rPos <= B.Length - 32
 
-            Dim vRec As Vector3 = New Vector3()
             Dim RealRec As CarRecReal = New CarRecReal()
 
 
@@ -200,49 +195,37 @@ Public Class CarrecInOut
                         RealRec.Time = vTime(0)
                     Case 4
 
-                        Dim vTimeX() As UShort = {0, 0, 0, 0}
-                        Dim vTimeX2() As UShort = {0, 0, 0, 0}
+                        Dim vVelocity() As UShort = {0, 0, 0, 0}
 
-                        System.Buffer.BlockCopy(B, 4 + rPos, vTimeX2, 0, 2)
+                        System.Buffer.BlockCopy(B, 4 + rPos, vVelocity, 0, 2)
 
-                        TRecord.velocityX = vTimeX2(0)
+                        TRecord.velocityX = vVelocity(0)
                         ' Velocity is scaled by 16383.5, so 32767 becomes 2.0 and 65535 about 4.0.
-                        RealRec.velocityX = CSng((vTimeX2(0) / 16383.5))
-
-                        vTimeX = New UShort() {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 4 + rPos, vTimeX, 0, 2)
+                        RealRec.velocityX = CSng((vVelocity(0) / 16383.5))
 
                         Exit Select
                     Case 6
 
-                        Dim vTimeX() As UShort = {0, 0, 0, 0}
-                        Dim vTimeX2() As UShort = {0, 0, 0, 0}
+                        Dim vVelocity() As UShort = {0, 0, 0, 0}
 
-                        System.Buffer.BlockCopy(B, 6 + rPos, vTimeX2, 0, 2)
+                        System.Buffer.BlockCopy(B, 6 + rPos, vVelocity, 0, 2)
 
-                        TRecord.velocityY = vTimeX2(0)
+                        TRecord.velocityY = vVelocity(0)
 
-                        RealRec.velocityY = CSng((vTimeX2(0) / 16383.5))
-
-                        vTimeX = New UShort() {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 6 + rPos, vTimeX, 0, 2)
+                        RealRec.velocityY = CSng((vVelocity(0) / 16383.5))
 
                         Exit Select
                     Case 8
 
-                        Dim vTimeX() As UShort = {0, 0, 0, 0}
-                        Dim vTimeX2() As UShort = {0, 0, 0, 0}
+                        Dim vVelocity() As UShort = {0, 0, 0, 0}
 
-                        System.Buffer.BlockCopy(B, 8 + rPos, vTimeX2, 0, 2)
+                        System.Buffer.BlockCopy(B, 8 + rPos, vVelocity, 0, 2)
 
-                        TRecord.velocityZ = CUShort(vTimeX2(0))
-                        RealRec.velocityZ = CSng(vTimeX2(0) / 16383.5)
-
+                        TRecord.velocityZ = vVelocity(0)
+                        RealRec.velocityZ = CSng(vVelocity(0) / 16383.5)
 
 
 
-                        vTimeX = New UShort() {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 8 + rPos, vTimeX, 0, 2)
 
                         Exit Select
                     Case 10
@@ -290,32 +273,32 @@ Public Class CarrecInOut
                         RealRec.BreakPedalPower = Single.Parse(B(rPos + iCount) / 100.0)
                         Exit Select
                     Case 19
-                        TRecord.Handbrake = Byte.Parse(B(rPos + iCount))
-                        RealRec.Handbrake = Byte.Parse(B(rPos + iCount))
+                        TRecord.Handbrake = B(rPos + iCount)
+                        RealRec.Handbrake = B(rPos + iCount)
                         Exit Select
                     Case 20
 
-                        Dim vTimeX() As Single = {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 20 + rPos, vTimeX, 0, 4)
+                        Dim vPosition() As Single = {0, 0, 0, 0}
+                        System.Buffer.BlockCopy(B, 20 + rPos, vPosition, 0, 4)
 
-                        TRecord.PositionX = vTimeX(0)
-                        RealRec.PositionX = vTimeX(0)
+                        TRecord.PositionX = vPosition(0)
+                        RealRec.PositionX = vPosition(0)
                         Exit Select
                     Case 24
 
-                        Dim vTimeX() As Single = {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 24 + rPos, vTimeX, 0, 4)
+                        Dim vPosition() As Single = {0, 0, 0, 0}
+                        System.Buffer.BlockCopy(B, 24 + rPos, vPosition, 0, 4)
 
-                        TRecord.PositionY = vTimeX(0)
-                        RealRec.PositionY = vTimeX(0)
+                        TRecord.PositionY = vPosition(0)
+                        RealRec.PositionY = vPosition(0)
                         Exit Select
                     Case 28
 
-                        Dim vTimeX() As Single = {0, 0, 0, 0}
-                        System.Buffer.BlockCopy(B, 28 + rPos, vTimeX, 0, 4)
+                        Dim vPosition() As Single = {0, 0, 0, 0}
+                        System.Buffer.BlockCopy(B, 28 + rPos, vPosition, 0, 4)
 
-                        TRecord.PositionZ = vTimeX(0)
-                        RealRec.PositionZ = vTimeX(0)
+                        TRecord.PositionZ = vPosition(0)
+                        RealRec.PositionZ = vPosition(0)
                         Exit Select
                 End Select
 
@@ -380,53 +363,53 @@ Public Class CarrecInOut
     End Function
 
     ''' <summary>
-    ''' Applies frame VL of record to the player's current vehicle; an index at or past the end does
-    ''' nothing.
+    ''' Applies record's frame at frameIndex to the player's current vehicle; an index at or past the
+    ''' end does nothing.
     ''' </summary>
-    Public Shared Sub nextRRR(ByVal VL As Integer)
+    Public Shared Sub nextRRR(ByVal frameIndex As Integer)
 
         Dim veh As Base.iAddressableObject = Game.LocalPlayer.Character.CurrentVehicle
 
-        If (record.Count > VL) Then
+        If (record.Count > frameIndex) Then
 
 
             ' The orientation matrix is reached through the pointer stored at 0x20 of the vehicle.
-            Dim curVehicle As Integer = MemBiter.Functions.GetInt(&H20, CUInt(veh.MemoryAddress))
+            Dim matrixAddress As Integer = MemBiter.Functions.GetInt(&H20, CUInt(veh.MemoryAddress))
 
-            Dim vecValue As Double = record.Item(VL).XYZRightX / 127.0
+            Dim vecValue As Double = record.Item(frameIndex).XYZRightX / 127.0
             If (vecValue > 1) Then
                 vecValue = vecValue - 2
             End If
             ' Right vector goes to 0x0-0x8 and top vector to 0x10-0x18, so rows are 16 bytes
             ' apart.
-            MemBiter.Functions.SetFloat(&H0, CUInt(curVehicle), CSng(vecValue))
-            MemBiter.Functions.SetFloat(&H4, CUInt(curVehicle), getRealVecValue(CSng(record.Item(VL).XYZRightY / 127.0)))
-            MemBiter.Functions.SetFloat(&H8, CUInt(curVehicle), getRealVecValue(CSng(record.Item(VL).XYZRightZ / 127.0)))
+            MemBiter.Functions.SetFloat(&H0, CUInt(matrixAddress), CSng(vecValue))
+            MemBiter.Functions.SetFloat(&H4, CUInt(matrixAddress), getRealVecValue(CSng(record.Item(frameIndex).XYZRightY / 127.0)))
+            MemBiter.Functions.SetFloat(&H8, CUInt(matrixAddress), getRealVecValue(CSng(record.Item(frameIndex).XYZRightZ / 127.0)))
 
-            MemBiter.Functions.SetFloat(&H10, CUInt(curVehicle), getRealVecValue(CSng(record.Item(VL).XYZTopX / 127.0)))
-            MemBiter.Functions.SetFloat(&H14, CUInt(curVehicle), getRealVecValue(CSng(record.Item(VL).XYZTopY / 127.0)))
-            MemBiter.Functions.SetFloat(&H18, CUInt(curVehicle), getRealVecValue(CSng(record.Item(VL).XYZTopZ / 127.0)))
+            MemBiter.Functions.SetFloat(&H10, CUInt(matrixAddress), getRealVecValue(CSng(record.Item(frameIndex).XYZTopX / 127.0)))
+            MemBiter.Functions.SetFloat(&H14, CUInt(matrixAddress), getRealVecValue(CSng(record.Item(frameIndex).XYZTopY / 127.0)))
+            MemBiter.Functions.SetFloat(&H18, CUInt(matrixAddress), getRealVecValue(CSng(record.Item(frameIndex).XYZTopZ / 127.0)))
 
-            Game.Console.Print(CStr(record.Item(VL).XYZRightX / 127.0))
-            Game.Console.Print(CStr(record.Item(VL).XYZRightY / 127.0))
-            Game.Console.Print(CStr(record.Item(VL).XYZRightZ / 127.0))
+            Game.Console.Print(CStr(record.Item(frameIndex).XYZRightX / 127.0))
+            Game.Console.Print(CStr(record.Item(frameIndex).XYZRightY / 127.0))
+            Game.Console.Print(CStr(record.Item(frameIndex).XYZRightZ / 127.0))
 
-            Game.Console.Print(record.Item(VL).PositionX & " : " & record.Item(VL).PositionY & " : " & record.Item(VL).PositionZ)
+            Game.Console.Print(record.Item(frameIndex).PositionX & " : " & record.Item(frameIndex).PositionY & " : " & record.Item(frameIndex).PositionZ)
 
             ' Position and speed are set only when the frame index changes; because L_REC starts
-            ' at 0, a first call with VL 0 does not move the car.
-            If (L_REC <> VL) Then
-                Game.LocalPlayer.Character.CurrentVehicle.Position = New Vector3(record.Item(VL).PositionX, record.Item(VL).PositionY, record.Item(VL).PositionZ)
-                L_REC = VL
-                Game.LocalPlayer.Character.CurrentVehicle.Speed = CSng(record.Item(VL).velocityX / 16383.5)
+            ' at 0, a first call with frameIndex 0 does not move the car.
+            If (L_REC <> frameIndex) Then
+                Game.LocalPlayer.Character.CurrentVehicle.Position = New Vector3(record.Item(frameIndex).PositionX, record.Item(frameIndex).PositionY, record.Item(frameIndex).PositionZ)
+                L_REC = frameIndex
+                Game.LocalPlayer.Character.CurrentVehicle.Speed = CSng(record.Item(frameIndex).velocityX / 16383.5)
             End If
 
 
             ' Steering, the second steering value and gas are written on every call, even when the
             ' frame is unchanged.
-            MemBiter.Functions.SetFloat(4312, CUInt(veh.MemoryAddress), CSng(record.Item(VL).SteeringAngle / 20.0))
-            MemBiter.Functions.SetFloat(4308, CUInt(veh.MemoryAddress), CSng(record.Item(VL).SteeringAngle / 127.0))
-            MemBiter.Functions.SetFloat(4324, CUInt(veh.MemoryAddress), CSng(record.Item(VL).GasPedalPower / 100.0))
+            MemBiter.Functions.SetFloat(4312, CUInt(veh.MemoryAddress), CSng(record.Item(frameIndex).SteeringAngle / 20.0))
+            MemBiter.Functions.SetFloat(4308, CUInt(veh.MemoryAddress), CSng(record.Item(frameIndex).SteeringAngle / 127.0))
+            MemBiter.Functions.SetFloat(4324, CUInt(veh.MemoryAddress), CSng(record.Item(frameIndex).GasPedalPower / 100.0))
 
         End If
 
@@ -448,7 +431,7 @@ Public Class CarrecInOut
         If (record.Count = 0) Then Exit Sub
         ' VB bounds are inclusive, so the buffer holds 32 * Count + 1 bytes and the file ends with
         ' one zero byte.
-        Dim TmpBuf(32 * CInt(record.Count)) As Byte
+        Dim TmpBuf(32 * record.Count) As Byte
 
         While i < record.Count
 
@@ -523,13 +506,13 @@ Public Class CarrecInOut
             If System.IO.File.Exists(Game.InstallFolder & "\scripts\" & InterCom.BOTS(0).PATH_DIR & "carrec" & fNew & ".txt") Then
                 System.IO.File.Delete(Game.InstallFolder & "\scripts\" & InterCom.BOTS(0).PATH_DIR & "carrec" & fNew & ".txt")
             End If
-            Dim rBinaryWriteData As New IO.StreamWriter(Game.InstallFolder & "\scripts\" & InterCom.BOTS(0).PATH_DIR & "carrec" & fNew & ".txt")
+            Dim textWriter As New IO.StreamWriter(Game.InstallFolder & "\scripts\" & InterCom.BOTS(0).PATH_DIR & "carrec" & fNew & ".txt")
             For Each trecD As CarRec In record
 
 
                 ' One line per frame with the same scaling as loadRRR, except steering is divided
                 ' by 10 and the handbrake is written raw.
-                rBinaryWriteData.WriteLine(trecD.Time.ToString() & " " & trecD.velocityX / 16383.5 & " " & _
+                textWriter.WriteLine(trecD.Time.ToString() & " " & trecD.velocityX / 16383.5 & " " & _
                                            trecD.velocityY / 16383.5 & " " & trecD.velocityZ / 16383.5 & " " & _
                                            trecD.XYZRightX / 127.0 & " " & trecD.XYZRightY / 127.0 & " " & _
                                            trecD.XYZRightZ / 127.0 & " " & trecD.XYZTopX / 127.0 & " " & _
@@ -539,7 +522,7 @@ Public Class CarrecInOut
                                               trecD.PositionX & " " & trecD.PositionY & " " & trecD.PositionZ)
 
             Next
-            rBinaryWriteData.Close()
+            textWriter.Close()
             Game.Console.Print("Dumped to carrec" & fNew & ".txt")
             ' The message names the slot file even when toFile was used.
             DrawHUD.showInfo("File " & RRR_Common.PATH_FILE(RRR_Common.RRR_SLOT) & " successfully written", False, 5000)

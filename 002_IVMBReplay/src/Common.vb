@@ -22,8 +22,8 @@ Module Common
     Public viewX As Single = 0
     Public viewY As Single = 0
 
-    Sub debugThis(ByVal strx As String, Optional ByVal str2 As String = "")
-        DrawHUD.showInfo(strx, False, 5000)
+    Sub debugThis(ByVal message As String, Optional ByVal str2 As String = "")
+        DrawHUD.showInfo(message, False, 5000)
     End Sub
 
 #Region "General Functions"
@@ -62,7 +62,7 @@ Module Common
         Return GTA.Native.Function.Call(Of Integer)("TIMERA")
     End Function
 
-    Function GetScreenPositionFromWorldCoordinate(ByVal XPOS As Vector3) As Vector2
+    Function GetScreenPositionFromWorldCoordinate(ByVal worldPos As Vector3) As Vector2
         Dim viewportID As Integer = 0
         Dim viewportPointer As Pointer
         Dim screenX As Pointer = New Pointer(GetType(Single))
@@ -70,12 +70,12 @@ Module Common
         viewportPointer = New Pointer(GetType(Integer))
         GTA.Native.Function.Call("GET_GAME_VIEWPORT_ID", viewportPointer)
         viewportID = viewportPointer.Value
-        GTA.Native.Function.Call("GET_VIEWPORT_POSITION_OF_COORD", XPOS.X, XPOS.Y, XPOS.Z, viewportID, screenX, screenY)
+        GTA.Native.Function.Call("GET_VIEWPORT_POSITION_OF_COORD", worldPos.X, worldPos.Y, worldPos.Z, viewportID, screenX, screenY)
         ' The cached pair is refreshed only when X and Y both differ from it by more than 20.
         ' Otherwise the last pair is returned, even though the native call above has run. With
-        ' viewX = 100 and XPOS.X = 130, X differs by 30, but if Y differs by 20 or less nothing
+        ' viewX = 100 and worldPos.X = 130, X differs by 30, but if Y differs by 20 or less nothing
         ' changes.
-        If Math.Abs(viewX - XPOS.X) > 20 And Math.Abs(viewY - XPOS.Y) > 20 Then
+        If Math.Abs(viewX - worldPos.X) > 20 And Math.Abs(viewY - worldPos.Y) > 20 Then
             ' Math.Round with 0 digits rounds halves to even, so 12.5 becomes 12 and 13.5 becomes
             ' 14.
             viewX = Math.Round(screenX.Value, 0)
@@ -197,7 +197,7 @@ Module Common
     ''' address second.
     ''' </summary>
     Function getRealVector(ByVal memAddress As Integer, ByVal off As Integer) As RealVector
-        Dim cvv As New RealVector
+        Dim vectors As New RealVector
         Dim v1, v2, v3 As Single
         ' The four vectors lie 16 bytes apart, three 4-byte floats each, and the fourth float of
         ' each row (off + 12, 28, 44) is not read. With off = 32, the position is read at 80, 84
@@ -205,24 +205,24 @@ Module Common
         v1 = MemBiter.Functions.GetFloat(off, memAddress) 'RightVector
         v2 = MemBiter.Functions.GetFloat(off + 4, memAddress)
         v3 = MemBiter.Functions.GetFloat(off + 8, memAddress)
-        cvv.RightVector = New GTAVector3(v1, v2, v3)
+        vectors.RightVector = New GTAVector3(v1, v2, v3)
 
         v1 = MemBiter.Functions.GetFloat(off + 16, memAddress) 'Top Vector
         v2 = MemBiter.Functions.GetFloat(off + 20, memAddress)
         v3 = MemBiter.Functions.GetFloat(off + 24, memAddress)
-        cvv.TopVector = New GTAVector3(v1, v2, v3)
+        vectors.TopVector = New GTAVector3(v1, v2, v3)
 
         v1 = MemBiter.Functions.GetFloat(off + 32, memAddress) 'Extra Vector
         v2 = MemBiter.Functions.GetFloat(off + 36, memAddress)
         v3 = MemBiter.Functions.GetFloat(off + 40, memAddress)
-        cvv.ExtraVector = New GTAVector3(v1, v2, v3)
+        vectors.ExtraVector = New GTAVector3(v1, v2, v3)
 
         v1 = MemBiter.Functions.GetFloat(off + 48, memAddress) 'Position
         v2 = MemBiter.Functions.GetFloat(off + 52, memAddress)
         v3 = MemBiter.Functions.GetFloat(off + 56, memAddress)
-        cvv.Position = New GTAVector3(v1, v2, v3)
+        vectors.Position = New GTAVector3(v1, v2, v3)
 
-        Return cvv
+        Return vectors
     End Function
 
     Public Class GTAVector3
@@ -236,8 +236,7 @@ Module Common
         End Sub
 
         Public Function distanceTo(ByVal pos As Vector3) As Single
-            Dim gv3 = New Vector3(X, Y, Z)
-            Return gv3.DistanceTo(pos)
+            Return New Vector3(X, Y, Z).DistanceTo(pos)
         End Function
 
         ''' <summary>
@@ -349,21 +348,19 @@ Public Class CVehicle
 
     Public Property GasTankHealth() As Single
         Get
-            ' 4392 is &H1128, EntityOffset.GasTankHealth.
-            Return MemBiter.Functions.GetFloat(4392, getAddress())
+            Return MemBiter.Functions.GetFloat(EntityOffset.GasTankHealth, getAddress())
         End Get
         Set(ByVal value As Single)
-            MemBiter.Functions.SetFloat(4392, getAddress(), value)
+            MemBiter.Functions.SetFloat(EntityOffset.GasTankHealth, getAddress(), value)
         End Set
     End Property
 
     Public Property HeadLightsIntensity() As Single
         Get
-            ' 4912 is &H1330, EntityOffset.LightIntensity.
-            Return MemBiter.Functions.GetFloat(4912, getAddress())
+            Return MemBiter.Functions.GetFloat(EntityOffset.LightIntensity, getAddress())
         End Get
         Set(ByVal value As Single)
-            MemBiter.Functions.SetFloat(4912, getAddress(), value)
+            MemBiter.Functions.SetFloat(EntityOffset.LightIntensity, getAddress(), value)
         End Set
     End Property
 
@@ -372,42 +369,37 @@ Public Class CVehicle
             ' Each read also prints the address to the game console.
             Game.Console.Print(getAddress())
             Dim v1, v2, v3 As Single
-            ' 624, 628 and 632 are &H270 to &H278, the CarComponentExhaust X, Y and Z offsets.
-            v1 = MemBiter.Functions.GetFloat(624, getAddress())
-            v2 = MemBiter.Functions.GetFloat(628, getAddress())
-            v3 = MemBiter.Functions.GetFloat(632, getAddress())
-            Dim av As Vector3 = New Vector3(v1, v2, v3)
-            Return av
+            v1 = MemBiter.Functions.GetFloat(EntityOffset.CarComponentExhaustX, getAddress())
+            v2 = MemBiter.Functions.GetFloat(EntityOffset.CarComponentExhaustY, getAddress())
+            v3 = MemBiter.Functions.GetFloat(EntityOffset.CarComponentExhaustZ, getAddress())
+            Return New Vector3(v1, v2, v3)
         End Get
     End Property
 
     Public Property EngineVolumeModifier1() As Single
         Get
-            ' 692 is &H2B4, EntityOffset.EngineSoundVol.
-            Return MemBiter.Functions.GetFloat(692, getAddress())
+            Return MemBiter.Functions.GetFloat(EntityOffset.EngineSoundVol, getAddress())
         End Get
         Set(ByVal value As Single)
-            MemBiter.Functions.SetFloat(692, getAddress(), value)
+            MemBiter.Functions.SetFloat(EntityOffset.EngineSoundVol, getAddress(), value)
         End Set
     End Property
 
     Public Property EngineVolumeModifier2() As Single
         Get
-            ' 700 is &H2BC, EntityOffset.EngineSoundVol2.
-            Return MemBiter.Functions.GetFloat(700, getAddress())
+            Return MemBiter.Functions.GetFloat(EntityOffset.EngineSoundVol2, getAddress())
         End Get
         Set(ByVal value As Single)
-            MemBiter.Functions.SetFloat(700, getAddress(), value)
+            MemBiter.Functions.SetFloat(EntityOffset.EngineSoundVol2, getAddress(), value)
         End Set
     End Property
 
     Public Property RPMModifier1() As Single
         Get
-            ' 4336 is &H10F0, EntityOffset.RPMLockAt.
-            Return MemBiter.Functions.GetFloat(4336, getAddress())
+            Return MemBiter.Functions.GetFloat(EntityOffset.RPMLockAt, getAddress())
         End Get
         Set(ByVal value As Single)
-            MemBiter.Functions.SetFloat(4336, getAddress(), value)
+            MemBiter.Functions.SetFloat(EntityOffset.RPMLockAt, getAddress(), value)
         End Set
     End Property
 
@@ -419,7 +411,7 @@ Public Class CVehicle
         If vehAddress > 0 Then
             Return vehAddress
         End If
-        Return MemBiter.Functions.GetAddressOfItemInPool(22812592, Handle)
+        Return MemBiter.Functions.GetAddressOfItemInPool(MemBiter.Functions.VehiclePoolOffset, Handle)
     End Function
 
     ''' <summary>

@@ -65,7 +65,6 @@ Module DrawHUD
             SoundIndex = 0
         End If
         If SoundIndex = -1 Then Exit Sub
-        Dim pos As Vector3 = Game.LocalPlayer.Character.Position
         If sound = "" Then
             ' Inside a vehicle the sound is attached to the current vehicle. On foot it plays as a
             ' frontend sound.
@@ -85,7 +84,7 @@ Module DrawHUD
         [Function].Call("SET_VARIABLE_ON_SOUND", SoundIndex, "Control", 0.3)
     End Sub
     Public Sub drawHud()
-        Dim relativePosition As Vector2 = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 2, Game.Resolution.Height / 1.3)
+        Dim textScale As Vector2 = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 2, Game.Resolution.Height / 1.3)
 
         drawMenu()
 
@@ -101,9 +100,9 @@ Module DrawHUD
             ' Dividing a fifth of the width and a quarter of the height by the resolution always
             ' gives a scale of 0.2 by 0.25, whatever the screen size. For example, 384 / 1920 =
             ' 0.2.
-            relativePosition = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 5, Game.Resolution.Height / 4)
-            .TextScaleHeight = relativePosition.Y
-            .TextScaleWidth = relativePosition.X
+            textScale = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 5, Game.Resolution.Height / 4)
+            .TextScaleHeight = textScale.Y
+            .TextScaleWidth = textScale.X
             .Font = 0
             If HUD2.Text = "" Then HUD2.Text = " "
 
@@ -130,7 +129,7 @@ Module DrawHUD
     Public Sub drawMenu()
         If Not MENU_ON Then Exit Sub
         Dim i As Integer = 0
-        Dim relativePosition As Vector2
+        Dim textScale As Vector2
         For Each Str As DrawString In menu
             If i = MENU_ID Then
                 Str.BackColor = Color.Beige
@@ -151,9 +150,9 @@ Module DrawHUD
                 Str.CentreText = False
                 ' Half of (1/3, 0.4) gives a menu text scale of about 0.167 by 0.2 on any
                 ' resolution.
-                relativePosition = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 3, Game.Resolution.Height / 2.5)
-                Str.TextScaleHeight = relativePosition.Y / 2
-                Str.TextScaleWidth = relativePosition.X / 2
+                textScale = DrawString.ScreenPositionToScreenPercent(Game.Resolution.Width / 3, Game.Resolution.Height / 2.5)
+                Str.TextScaleHeight = textScale.Y / 2
+                Str.TextScaleWidth = textScale.X / 2
                 Str.Font = 0
                 Str.PositionY = 180 + (56 * i)
                 Str.DrawText()
@@ -243,7 +242,6 @@ Public Class DrawString
 
         Dim width As Single
         Dim pos As PointF
-        Dim textPointer As Pointer = New Pointer(GetType(Integer))
         pos = New PointF(PositionX, PositionY)
         Dim relativePosition As Vector2 = DrawString.ScreenPositionToScreenPercent(pos.X, pos.Y)
         [Function].Call("SET_TEXT_FONT", Font)
