@@ -18,7 +18,7 @@ Module ExtraMenu
     Public StructAddress As Integer = getBase2() + 14591776  ' default address
 
 
-    Dim tempName As String = ""
+    Dim vehicleName As String = ""
 
     Public SELECTED_STRUCT_EDIT As Integer = 0
 
@@ -95,7 +95,7 @@ Module ExtraMenu
         MENU_ITEMS(5) = "Exprimental path"
     End Sub
     Public Sub loadStruct(file As String)
-        loadTemporary()
+        loadTimecycModifierNames()
         Dim a As Integer = 0
         ' If the file is missing, the field lists keep their old contents and a stays 0, so entry
         ' 0 is addressed.
@@ -157,7 +157,7 @@ Module ExtraMenu
 
         Game.Console.Print("L:oaded")
     End Sub
-    Public Sub loadTemporary()
+    Public Sub loadTimecycModifierNames()
         NAMES_LIST.Clear()
         HASHES_LIST.Clear()
         For i = 0 To 4 Step 1
@@ -261,9 +261,9 @@ Module ExtraMenu
 
                 If Game.LocalPlayer.Character.isSittingInVehicle Then
 
-                    ' tempName is set as a side effect; drawTimecycMenu uses it as the title when
+                    ' vehicleName is set as a side effect; drawTimecycMenu uses it as the title when
                     ' editing handling.
-                    tempName = CHandlingData.getVehicleName(Game.LocalPlayer.Character.CurrentVehicle)
+                    vehicleName = CHandlingData.getVehicleName(Game.LocalPlayer.Character.CurrentVehicle)
 
                     Return CHandlingData.getVehicleHandlingAddress(Game.LocalPlayer.Character.CurrentVehicle)
                 End If
@@ -272,10 +272,10 @@ Module ExtraMenu
 
                 ' A valid recorded bot vehicle wins over the player's own vehicle here.
                 If REC_CAR2.Count > CURRENT_BOT And CURRENT_BOT >= 0 Then
-                    tempName = CHandlingData.getVehicleName(REC_CAR2(CURRENT_BOT))
+                    vehicleName = CHandlingData.getVehicleName(REC_CAR2(CURRENT_BOT))
                     Return CHandlingData.getVehicleHandlingAddress(REC_CAR2(CURRENT_BOT))
                 ElseIf Game.LocalPlayer.Character.isSittingInVehicle Then
-                    tempName = CHandlingData.getVehicleName(Game.LocalPlayer.Character.CurrentVehicle)
+                    vehicleName = CHandlingData.getVehicleName(Game.LocalPlayer.Character.CurrentVehicle)
                     Return CHandlingData.getVehicleHandlingAddress(Game.LocalPlayer.Character.CurrentVehicle)
                 End If
 
@@ -300,30 +300,27 @@ Module ExtraMenu
         End If
         If MENU_OFFSET < 0 Then MENU_OFFSET = 0
 
-        Dim type As String
         Dim value2 As String = ""
 
-        Dim tSt = getStruct(SELECTED_STRUCT_EDIT)
+        Dim structBase = getStruct(SELECTED_STRUCT_EDIT)
         ' 0 means no entry to edit, e.g. no bot car and the player on foot.
-        If tSt = 0 Then Exit Sub
+        If structBase = 0 Then Exit Sub
 
         If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Flt Then
-            value2 = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
+            value2 = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase)
         End If
         If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Int Then
-            value2 = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
+            value2 = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase)
         End If
         If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Byt Then
-            value2 = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
+            value2 = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase)
         End If
-
-        type = STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET).ToString()
 
         ' The first 4 bytes of a timecycle entry are compared against the modifier name hashes, so
         ' an unmatched hash leaves the title empty and PageDown does nothing.
-        Dim l2 As UInt32 = GetUnsignedInt(0, tSt)
+        Dim entryHash As UInt32 = GetUnsignedInt(0, structBase)
         Dim actualName As String = ""
-        Dim r = HASHES_LIST.IndexOf(l2)
+        Dim r = HASHES_LIST.IndexOf(entryHash)
 
         If r >= 0 Then
             actualName = NAMES_LIST(r)
@@ -339,8 +336,8 @@ Module ExtraMenu
 
 
         If SELECTED_STRUCT_EDIT = 2 Then
-            MENU_NAME = tempName
-            actualName = tempName
+            MENU_NAME = vehicleName
+            actualName = vehicleName
         End If
 
 
@@ -353,25 +350,25 @@ Module ExtraMenu
         If getMouseWheel() > 0 Then
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Flt Then
-                Dim a As Single = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt) + incrementValue
+                Dim a As Single = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase) + incrementValue
                 If a < 0 Then a = 0
                 ' The wheel only changes the value while left Shift is held; without Shift it
                 ' moves the selection below.
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Int Then
-                Dim a As Integer = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt) + 1
+                Dim a As Integer = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase) + 1
                 If a < 0 Then a = 0
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Byt Then
-                Dim a As Byte = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
+                Dim a As Byte = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase)
 
                 ' a + 10 is computed as Integer, so 250 gives 260 and is capped at 255 instead of
                 ' overflowing the Byte.
@@ -382,7 +379,7 @@ Module ExtraMenu
                 End If
 
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
 
@@ -390,23 +387,23 @@ Module ExtraMenu
 
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Flt Then
-                Dim a As Single = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt) - incrementValue
+                Dim a As Single = MemBiter.Functions.GetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase) - incrementValue
                 If a < 0 Then a = 0
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetFloat(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Int Then
-                Dim a As Integer = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt) - 1
+                Dim a As Integer = MemBiter.Functions.GetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase) - 1
                 If a < 0 Then a = 0
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetInt(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
 
             If STRUCT_LIST_TYPES(GTA_MENU_ITEM + MENU_OFFSET) = TimecycDataTypes.Byt Then
-                Dim a As Byte = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt)
+                Dim a As Byte = MemBiter.Functions.GetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase)
                 ' 5 - 10 gives -5, which is floored to 0.
                 If a - 10 <= 0 Then
                     a = 0
@@ -415,7 +412,7 @@ Module ExtraMenu
                 End If
 
                 If Game.isKeyPressed(Keys.LShiftKey) Then
-                    MemBiter.Functions.SetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), tSt, a)
+                    MemBiter.Functions.SetByte(STRUCT_LIST(GTA_MENU_ITEM + MENU_OFFSET), structBase, a)
                 End If
             End If
         End If
@@ -461,7 +458,6 @@ Module ExtraMenu
         If MENU_OFFSET < 0 Then MENU_OFFSET = 0
 
 
-        Dim type As String = ""
         isDoubleClick = False
 
 

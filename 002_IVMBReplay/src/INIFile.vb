@@ -35,7 +35,6 @@ Module INIFile
         Dim pedComponents As String
 
         Dim settings As SettingsFile = Nothing
-        Dim playerIni As String = ""
 
 
         If Not File.Exists(GTA.Game.InstallFolder & "\scripts\mbreplay\" & filename & ".ini") Then
@@ -166,8 +165,7 @@ SKIP_CAR_SAVE:
         If Not (e.Contains(",")) Then
             Return System.Drawing.Color.FromName(e)
         End If
-        Dim checkString As String = e
-        Dim arr() As String = checkString.Split(New Char() {","c})
+        Dim arr() As String = e.Split(New Char() {","c})
         If arr.Length = 4 Then
             Return System.Drawing.Color.FromArgb(Integer.Parse(arr(0)), Integer.Parse(arr(1)), Integer.Parse(arr(2)), Integer.Parse(arr(3)))
         End If
@@ -182,7 +180,6 @@ SKIP_CAR_SAVE:
     Public Sub loadAll(ByVal filename As String, ByVal slot As Integer)
 
         Dim settings As SettingsFile = Nothing
-        Dim playerIni As String = ""
 
         RRR_FileData.reloadDisclaimer("r3play_readme.txt")
 
@@ -196,8 +193,7 @@ SKIP_CAR_SAVE:
         settings.Load()
 
         InterCom.BOTS(0).PATH_DIR = settings.GetValueString("DIR_PATH", "GENERAL", InterCom.BOTS(0).PATH_DIR)
-        Dim rDens = settings.GetValueFloat("REC_DENSITY", "GENERAL", InterCom.BOTS(0).REC_DENSITY)
-        InterCom.BOTS(0).REC_DENSITY = rDens
+        InterCom.BOTS(0).REC_DENSITY = settings.GetValueFloat("REC_DENSITY", "GENERAL", InterCom.BOTS(0).REC_DENSITY)
         InterCom.BOTS(0).PRECISION_HEADING = settings.GetValueFloat("PRECISION", "HANDLING", InterCom.BOTS(0).PRECISION_HEADING)
         InterCom.BOTS(0).STEER_DISTANCE = settings.GetValueFloat("STEER_DISTANCE", "HANDLING", InterCom.BOTS(0).STEER_DISTANCE)
         InterCom.BOTS(0).FRICTION_FRONT_FIX = settings.GetValueFloat("FRICTION_FRONT_FIX", "HANDLING", InterCom.BOTS(0).FRICTION_FRONT_FIX)
@@ -271,7 +267,7 @@ SKIP_CAR_SAVE:
         Dim CarModelString As String
         Dim carColors As String
         Dim botPedModel As Model
-        Dim model2 As Model
+        Dim botCarModel As Model
         Dim outSplitArray() As String
         Dim pedModel As String
         Dim slotCounter As Integer
@@ -286,17 +282,17 @@ SKIP_CAR_SAVE:
             End If
             CarModelString = settings.GetValueString("BOT_" & CStr(slotCounter), "AI_CAR_MODELS", "")
             If IsNumeric(CarModelString) Then
-                model2 = New Model(Integer.Parse(CarModelString))
+                botCarModel = New Model(Integer.Parse(CarModelString))
             Else
-                model2 = New Model(CarModelString)
+                botCarModel = New Model(CarModelString)
             End If
             GTA.Game.Console.Print("444")
             GTA.Game.Console.Print(RRRBot.NEW_RRR_LIST.Count)
             ' An unusable car model is stored as 0 rather than as its hash.
-            If Not model2.IsValid Or Not model2.IsVehicle Then
+            If Not botCarModel.IsValid Or Not botCarModel.IsVehicle Then
                 RRRBot.NEW_RRR_LIST(slot).AI_CAR_MODELS(slotCounter) = 0
             Else
-                RRRBot.NEW_RRR_LIST(slot).AI_CAR_MODELS(slotCounter) = model2.Hash
+                RRRBot.NEW_RRR_LIST(slot).AI_CAR_MODELS(slotCounter) = botCarModel.Hash
             End If
 
             ' An invalid or non-ped model falls back to M_Y_MULTIPLAYER.
@@ -319,23 +315,21 @@ SKIP_CAR_SAVE:
             BOT_MULTIPLIERS(slotCounter) = settings.GetValueFloat("BOT_" & CStr(slotCounter), "AI_MULTIPLIERS", 100) / 100
         Next
 
-        Dim xytmp As Vector3
-        Dim xzytmp As Vector3
-        Dim xzcounter As Integer
+        Dim camOffset As Vector3
+        Dim camPos As Vector3
+        Dim camIndex As Integer
         ' Nothing for a Vector3 is the zero vector. A camera key stored as 0,0,0 therefore looks
         ' the same as a missing one and is ignored. Indices 0 to 10 require 11 entries in both
         ' offset arrays.
         Dim emptyVector As Vector3 = Nothing
-        For xzcounter = 0 To 10
-            xytmp = settings.GetValueVector3("CAM_OFFSET_" & CStr(xzcounter), "CAMERA", emptyVector)
-            If (Not xytmp = emptyVector) Then RRR_Common.CAM_OFFSETS_2(xzcounter) = xytmp
-            xzytmp = settings.GetValueVector3("CAM_POS_" & CStr(xzcounter), "CAMERA", emptyVector)
-            If (Not xzytmp = emptyVector) Then RRR_Common.CAM_OFFSETS(xzcounter) = xzytmp
+        For camIndex = 0 To 10
+            camOffset = settings.GetValueVector3("CAM_OFFSET_" & CStr(camIndex), "CAMERA", emptyVector)
+            If (Not camOffset = emptyVector) Then RRR_Common.CAM_OFFSETS_2(camIndex) = camOffset
+            camPos = settings.GetValueVector3("CAM_POS_" & CStr(camIndex), "CAMERA", emptyVector)
+            If (Not camPos = emptyVector) Then RRR_Common.CAM_OFFSETS(camIndex) = camPos
         Next
 
-        Dim i As Integer
         Dim c As Integer
-        i = 0
         ' Each value name in BEST_TIMES is a driver name, and its value is that driver's time.
         ' Empty names are skipped, which leaves trailing slots at 0 or Nothing.
         c = settings.GetValueNames("BEST_TIMES").Length
@@ -350,17 +344,14 @@ SKIP_CAR_SAVE:
                     Exit For
                 End If
                 ' A name with no readable time gets 100000.
-                Dim bt As Integer = settings.GetValueInteger(s, "BEST_TIMES", "100000")
-                BEST_TIMES(BEST_COUNTER) = bt
+                BEST_TIMES(BEST_COUNTER) = settings.GetValueInteger(s, "BEST_TIMES", "100000")
                 BEST_DRIVERS(BEST_COUNTER) = s
                 BEST_COUNTER += 1
             End If
-            i += 1
         Next
         ' c counts every name, including skipped empty ones.
         GTA.Game.Console.Print("Loaded " & c & " high scores..." & BEST_DRIVERS.Length)
 
-        i = 0
         settings.Dispose()
     End Sub
 

@@ -21,14 +21,14 @@ Module R3_Scores
 
         Dim RETURN_LIST As List(Of Integer) = New List(Of Integer)
         If items.Contains(",") Then
-            Dim RAG As String() = items.Split(",")
-            If RAG.Length > 0 Then
+            Dim pieces As String() = items.Split(",")
+            If pieces.Length > 0 Then
                 Dim d As Integer = 0
 
-                While d <= RAG.Length - 1
+                While d <= pieces.Length - 1
 
-                    If IsNumeric(RAG(d)) = True Then
-                        RETURN_LIST.Add(Integer.Parse(RAG(d)))
+                    If IsNumeric(pieces(d)) = True Then
+                        RETURN_LIST.Add(Integer.Parse(pieces(d)))
                     End If
 
                     d += 1
@@ -131,7 +131,6 @@ Module R3_Scores
 
     Sub exportScores()
         Dim iniFile As SettingsFile = Nothing
-        Dim debugText As String = ""
         ' Without an existing file nothing is saved; this routine never creates it.
         If System.IO.File.Exists(Game.InstallFolder & "\scripts\mbreplay\scores\hscores.dat") = False Then
             Return
@@ -155,7 +154,7 @@ Module R3_Scores
 
                 Dim sTrack As String = iniFile.GetValueString(Convert.ToString(s.Track), "BY_TRACK", "") & "," & numCats + currIndex
                 iniFile.SetValue(Convert.ToString(s.Track), "BY_TRACK", sTrack)
-                iniFile.SetValue(Convert.ToString(s.Car), "BY_VEHICLE", iniFile.GetValueString(Convert.ToString(s.Car), "BY_VEHICLE", "") & "," & numCats + currIndex)
+                iniFile.SetValue(s.Car, "BY_VEHICLE", iniFile.GetValueString(s.Car, "BY_VEHICLE", "") & "," & numCats + currIndex)
                 iniFile.SetValue("NAME", "HIGH_SCORE_" & numCats + currIndex, s.DriverName)
                 iniFile.SetValue("CAR", "HIGH_SCORE_" & numCats + currIndex, s.Car)
                 iniFile.SetValue("TRACK", "HIGH_SCORE_" & numCats + currIndex, s.Track)
@@ -173,7 +172,6 @@ Module R3_Scores
     End Sub
     Sub importScores(ByVal scoreType As Integer, ByVal scoreSearchString As String) 'type 0 is track 1 is car 2 is class
         Dim iniFile As SettingsFile = Nothing
-        Dim debugText As String = ""
         Game.Console.Print("Searching for : " & scoreSearchString)
         If System.IO.File.Exists(Game.InstallFolder & "\scripts\mbreplay\scores\hscores.dat") Then
 
@@ -215,14 +213,14 @@ Module R3_Scores
             ' A leading comma, as export writes onto an empty base (",5"), still yields 5 because
             ' the empty piece fails IsNumeric and is skipped.
             If currentScores.Contains(",") Then
-                Dim RAG As String() = currentScores.Split(",")
-                If RAG.Length > 0 Then
+                Dim pieces As String() = currentScores.Split(",")
+                If pieces.Length > 0 Then
                     Dim d As Integer = 0
 
-                    While d <= RAG.Length - 1
+                    While d <= pieces.Length - 1
 
-                        If IsNumeric(RAG(d)) = True Then
-                            scoreKeysList.Add(Integer.Parse(RAG(d)))
+                        If IsNumeric(pieces(d)) = True Then
+                            scoreKeysList.Add(Integer.Parse(pieces(d)))
                         End If
 
                         d += 1
