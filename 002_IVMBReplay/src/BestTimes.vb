@@ -74,7 +74,7 @@ Module BestTimes
 				' Times are in milliseconds and are rounded to whole seconds, e.g. 95400 becomes
 				' 95 and shows as 00:01:35.
 				Dim ts As TimeSpan = New TimeSpan(0, 0, 0, CType(TimesArray(j) / 1000, Integer))
-				MENU_ITEMS(j) = Convert.ToString(DriversArray(j)) & " | ~y~" & ts.ToString
+				MENU_ITEMS(j) = DriversArray(j) & " | ~y~" & ts.ToString
 			End If
 		Next
 	End Sub
@@ -155,7 +155,7 @@ Module BestTimes
 			For j As Integer = 0 To TimesArray.Length - 1
 				If MENU_ITEMS.Length > j Then
 					Dim ts As TimeSpan = New TimeSpan(0, 0, 0, CType(TimesArray(j) / 1000, Integer))
-					MENU_ITEMS(j) = Convert.ToString(DriversArray(j)) & " | ~y~" & ts.ToString
+					MENU_ITEMS(j) = DriversArray(j) & " | ~y~" & ts.ToString
 				End If
 			Next
 		End If

@@ -85,7 +85,6 @@ Public Class CHandlingData
         If Not GTA.Game.Exists(GTA.Game.LocalPlayer.Character.CurrentVehicle) Then Return
         Dim vehicle As GTA.base.iAddressableObject = GTA.Game.LocalPlayer.Character.CurrentVehicle
         Dim vehModel As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, vehicle.MemoryAddress)
-        Dim actualHandlingID As Integer = CModelInfo.readModelInfoInt(vehModel, CModelInfo.ModelOffsets.HandlingIndex)
         ' The model's HandlingIndex is pointed at the source entry.
         CModelInfo.writeModelInfoInt(vehModel, CModelInfo.ModelOffsets.HandlingIndex, srcHandlingID)
 
@@ -95,7 +94,6 @@ Public Class CHandlingData
         ' zero.
         If Not GTA.Game.Exists(veh) Then Return 0
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim vehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         ' Boats and bikes keep their handling behind a different pointer field. The bike check
         ' runs after the boat check, so it wins if both flags are set.
@@ -113,7 +111,6 @@ Public Class CHandlingData
     Public Shared Function getModelHandlingInt(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo) As Integer
         If Not GTA.Game.Exists(veh) Then Return 0
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
@@ -127,7 +124,6 @@ Public Class CHandlingData
     Public Shared Function getModelHandlingByte(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo) As Byte
         If Not GTA.Game.Exists(veh) Then Return 0
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
@@ -138,40 +134,37 @@ Public Class CHandlingData
     ''' Writes a float at mhandling in whichever struct the boat or bike checks select. A missing
     ''' vehicle is skipped silently.
     ''' </summary>
-    Public Shared Sub setModelHandlingFloat(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo, ByVal fl As Single)
+    Public Shared Sub setModelHandlingFloat(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo, ByVal value As Single)
         If Not GTA.Game.Exists(veh) Then Return
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
-        Call Functions.SetFloat(mhandling, VehHandlingAddr, fl)
+        Call Functions.SetFloat(mhandling, VehHandlingAddr, value)
     End Sub
     ''' <summary>
     ''' Same as setModelHandlingFloat, but writes a 4-byte integer.
     ''' </summary>
-    Public Shared Sub setModelHandlingInt(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo, ByVal fl As Integer)
+    Public Shared Sub setModelHandlingInt(ByVal veh As GTA.Vehicle, ByVal mhandling As CHandlingData.CVehicleInfo, ByVal value As Integer)
         If Not GTA.Game.Exists(veh) Then Return
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
-        Call Functions.SetInt(mhandling, VehHandlingAddr, fl)
+        Call Functions.SetInt(mhandling, VehHandlingAddr, value)
     End Sub
     Public Shared Function getNumberofGears(ByVal veh As GTA.Vehicle) As Integer
         ' Exit Function leaves the default Integer, so a missing vehicle reports 0 gears.
         If Not GTA.Game.Exists(veh) Then Exit Function
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
-        ' 64 is &H40, m_nDriveGears. Only its first byte is read.
-        Return Functions.GetByte(64, VehHandlingAddr)
+        ' Only its first byte is read.
+        Return Functions.GetByte(CVehicleInfo.m_nDriveGears, VehHandlingAddr)
     End Function
     ''' <summary>
     ''' Returns 0 for a missing vehicle. Otherwise it returns the base address the CVehicleInfo
@@ -180,7 +173,6 @@ Public Class CHandlingData
     Public Shared Function getVehicleHandlingAddress(ByVal veh As GTA.Vehicle) As Integer
         If Not GTA.Game.Exists(veh) Then Return 0
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
@@ -195,7 +187,6 @@ Public Class CHandlingData
         Dim str(16) As Char
 
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
@@ -218,38 +209,35 @@ Public Class CHandlingData
     Public Shared Sub setNumberofGears(ByVal veh As GTA.Vehicle, ByVal numberOfGears As Integer)
         If Not GTA.Game.Exists(veh) Then Return
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
         ' Writes one byte at &H40, the same byte getNumberofGears reads.
-        Call Functions.SetByte(64, VehHandlingAddr, numberOfGears)
+        Call Functions.SetByte(CVehicleInfo.m_nDriveGears, VehHandlingAddr, numberOfGears)
     End Sub
     Public Shared Sub setGearRatio(ByVal veh As GTA.Vehicle, ByVal gear As GearRatio, ByVal Value As Single)
         If Not GTA.Game.Exists(veh) Then Return
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
         ' Gear slots are 4-byte floats starting at 84 (&H54, m_fGearReverse). For Third (3) that
         ' gives 84 + 12 = 96, which is &H60, m_fGearThird.
-        Call Functions.SetFloat(84 + (4 * gear), VehHandlingAddr, Value)
+        Call Functions.SetFloat(CVehicleInfo.m_fGearReverse + (4 * gear), VehHandlingAddr, Value)
     End Sub
     Public Shared Function getGearRatio(ByVal veh As GTA.Vehicle, ByVal gear As GearRatio) As Single
         If Not GTA.Game.Exists(veh) Then Return 0
         ' Seventh (7) is the last slot, at 84 + 28 = 112 (&H70). Anything higher returns 0 instead
         ' of reading m_fBrakeForce and the fields after it.
-        If gear > 7 Then Return 0
+        If gear > GearRatio.Seventh Then Return 0
         Dim VehPtr As GTA.base.iAddressableObject = veh
-        Dim VehModelType As Integer = Functions.GetByte(CEntity.EntityOffset.ModelID, VehPtr.MemoryAddress)
         Dim vehHandlingPtr As CVehicle.EntityOffset = CVehicle.EntityOffset.CHandlingStruct
         If veh.Model.isBoat Then vehHandlingPtr = CVehicle.EntityOffset.CBoatStruct
         If veh.Model.isBike Then vehHandlingPtr = CVehicle.EntityOffset.CBikeHandlingStruct
         Dim VehHandlingAddr As Integer = Functions.GetInt(vehHandlingPtr, VehPtr.MemoryAddress)
-        Return Functions.GetFloat(84 + (4 * gear), VehHandlingAddr)
+        Return Functions.GetFloat(CVehicleInfo.m_fGearReverse + (4 * gear), VehHandlingAddr)
     End Function
 
 

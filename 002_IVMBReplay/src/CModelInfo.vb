@@ -52,10 +52,10 @@ Public Class CModelInfo
             Return ""
         End If
 
-        ' The byte at offset &H2E of the vehicle's memory is used as the model index for the model
+        ' The ModelID byte of the vehicle's memory is used as the model index for the model
         ' info lookup.
-        Dim VehhandlingArrayIndex As Integer = MemBiter.Functions.GetByte(&H2E, veh.MemoryAddress)
-        Dim handlingIndex As Integer = readModelInfoInt(VehhandlingArrayIndex, ModelOffsets.HandlingIndex)
+        Dim vehModel As Integer = MemBiter.Functions.GetByte(CEntity.EntityOffset.ModelID, veh.MemoryAddress)
+        Dim handlingIndex As Integer = readModelInfoInt(vehModel, ModelOffsets.HandlingIndex)
         Dim address As Integer = MemBiter.Functions.getAddressOfArray(handlingIndex)
 
         Dim currentEnum As CHandlingData.CVehicleInfo = CType(SearchOffset, CHandlingData.CVehicleInfo)
@@ -66,9 +66,6 @@ Public Class CModelInfo
             CVehicleName(i) = Convert.ToChar(MemBiter.Functions.GetByte(i, address))
         Next
 
-
-        Dim p As String = Convert.ToString(CVehicleName)
-        p = p.Trim
 
         If SearchOffset = 0 Then
             debugThis("ADRESA: " & currentEnum.ToString() & " = " & Convert.ToString(CVehicleName), "")
@@ -104,12 +101,10 @@ Public Class CModelInfo
         Dim playerVehicle As GTA.Vehicle = GTA.Game.LocalPlayer.Character.CurrentVehicle
 
 
-        Dim VehhandlingArrayIndex As Integer = MemBiter.Functions.GetByte(&H2E, playerVehicle.MemoryAddress)
-        Dim handlingIndex As Integer = readModelInfoInt(VehhandlingArrayIndex, ModelOffsets.HandlingIndex)
+        Dim vehModel As Integer = MemBiter.Functions.GetByte(CEntity.EntityOffset.ModelID, playerVehicle.MemoryAddress)
+        Dim handlingIndex As Integer = readModelInfoInt(vehModel, ModelOffsets.HandlingIndex)
 
         GTA.Game.Console.Print(handlingIndex)
-
-        Dim address As Integer = MemBiter.Functions.getAddressOfArray(handlingIndex)
 
         Return Nothing
 

@@ -3,7 +3,7 @@ Imports GTA, GTA.Math, System.Drawing, System.Windows.Forms
 Module Handling
 
     ' The live values of the edited vehicle's handling, as the menu rows show them.
-    Dim power, breaks, inertia, collision, deformation, suspension, accel As Single
+    Dim power, breaks, maxSpeed, collision, deformation, suspension, accel As Single
 
 
     ''' <summary>
@@ -21,8 +21,8 @@ Module Handling
             'We read the vehicle's break power, in case we change it manually without using the menu
             breaks = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fBrakeForce)
 
-            'We read the vehicle's Inertia power, in case we change it manually without using the menu
-            inertia = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething)
+            'We read the vehicle's max speed, in case we change it manually without using the menu
+            maxSpeed = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething)
 
             'We read the vehicle's Collision value, in case we change it manually without using the menu
             collision = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fCollisionDamageMult)
@@ -70,13 +70,13 @@ Module Handling
                 ' times 3.6, as m/s to km/h: 50 shows as 180 km/h, and one step is 18 km/h.
                 If GTA_MENU_ITEM = 2 Then
                     If (getMouseWheel() > 0) Then
-                        inertia = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething) - 5
-                        CHandlingData.setModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething, inertia)
-                        DrawHUD.showInfo("Setting max speed to " & inertia * 3.6, False, 5000)
+                        maxSpeed = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething) - 5
+                        CHandlingData.setModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething, maxSpeed)
+                        DrawHUD.showInfo("Setting max speed to " & maxSpeed * 3.6, False, 5000)
                     ElseIf (getMouseWheel() < 0) Then
-                        inertia = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething) + 5
-                        CHandlingData.setModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething, inertia)
-                        DrawHUD.showInfo("Setting max speed to " & inertia * 3.6, False, 5000)
+                        maxSpeed = CHandlingData.getModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething) + 5
+                        CHandlingData.setModelHandlingFloat(Game.LocalPlayer.Character.CurrentVehicle, CHandlingData.CVehicleInfo.m_fGearRatioSomething, maxSpeed)
+                        DrawHUD.showInfo("Setting max speed to " & maxSpeed * 3.6, False, 5000)
                     End If
                 End If
 
@@ -157,7 +157,7 @@ Module Handling
             ' speed is floored after conversion: 41.7 gives 150.12, shown as 150 km/h.
             MENU_ITEMS(0) = "Engine power: " & power
             MENU_ITEMS(1) = "Break power: " & breaks
-            MENU_ITEMS(2) = "Max Speed: " & Math.Floor(inertia * 3.6) & " km/h"
+            MENU_ITEMS(2) = "Max Speed: " & Math.Floor(maxSpeed * 3.6) & " km/h"
             MENU_ITEMS(3) = "Collision: " & collision
             MENU_ITEMS(4) = "Deformation: " & deformation
             MENU_ITEMS(5) = "Suspension: " & suspension

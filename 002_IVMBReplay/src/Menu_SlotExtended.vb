@@ -48,16 +48,16 @@ Public Module Menu_SlotExtended
                         End If
                     Else
                         If Not Game.LocalPlayer.Character.isSittingInVehicle() Then
-                            Dim mtrx = RRR_FileData.readPosFromMemory(RRR_SLOT, 0)
+                            Dim startPos = RRR_FileData.readPosFromMemory(RRR_SLOT, 0)
                             ' A zero vector means the slot has no start position, so nothing is
                             ' moved.
-                            If Not mtrx = New Vector3(0.0F, 0.0F, 0.0F) Then
-                                Game.LocalPlayer.Character.Position = mtrx
+                            If Not startPos = New Vector3(0.0F, 0.0F, 0.0F) Then
+                                Game.LocalPlayer.Character.Position = startPos
                             End If
                         Else
-                            Dim mtrx = RRR_FileData.readPosFromMemory(RRR_SLOT, 0)
-                            If Not mtrx = New Vector3(0.0F, 0.0F, 0.0F) Then
-                                ' mtrx is used only for the zero check, and the vehicle is updated
+                            Dim startPos = RRR_FileData.readPosFromMemory(RRR_SLOT, 0)
+                            If Not startPos = New Vector3(0.0F, 0.0F, 0.0F) Then
+                                ' startPos is used only for the zero check, and the vehicle is updated
                                 ' from the slot itself.
                                 RRR_CreateAndReload.updateVehicleRotationWithMatrix(Game.LocalPlayer.Character.CurrentVehicle, RRR_SLOT)
                             End If

@@ -182,10 +182,10 @@ Module SettingsMenu
                 With DirectCast(slotcar, GTA.base.iAddressableObject)
                     ' The front value is written at two offsets and the rear value at two, all
                     ' relative to the car's MemoryAddress.
-                    MemBiter.Functions.SetFloat(&H1548, CUInt(.MemoryAddress), BOTS(0).FRICTION_FRONT_FIX)
-                    MemBiter.Functions.SetFloat(&H16B8, CUInt(.MemoryAddress), BOTS(0).FRICTION_REAR_FIX)
-                    MemBiter.Functions.SetFloat(&H1828, CUInt(.MemoryAddress), BOTS(0).FRICTION_FRONT_FIX)
-                    MemBiter.Functions.SetFloat(&H1998, CUInt(.MemoryAddress), BOTS(0).FRICTION_REAR_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel0Friction, CUInt(.MemoryAddress), BOTS(0).FRICTION_FRONT_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel1Friction, CUInt(.MemoryAddress), BOTS(0).FRICTION_REAR_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel2Friction, CUInt(.MemoryAddress), BOTS(0).FRICTION_FRONT_FIX)
+                    MemBiter.Functions.SetFloat(CVehicle.EntityOffset.Wheel3Friction, CUInt(.MemoryAddress), BOTS(0).FRICTION_REAR_FIX)
 
                     If BOT_RRR_ID(slot) = RRR_SLOT Then
                         ' SET_PLAYBACK_SPEED is called only when the recording is loaded and
