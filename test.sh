@@ -10,9 +10,9 @@ sh install.sh
 runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
 log=$(mktemp)
 status=0
-mono "$runner" 001_MemBiter/tests/bin/Debug/net48/MemBiter.Tests.dll -noappdomain -parallel none | tee -a "$log" || status=1
-for class in $(grep -l "<Fact" 002_IVMBReplay/tests/*.vb | xargs sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/\1/p'); do
-    mono "$runner" 002_IVMBReplay/tests/bin/Debug/net48/IVMBReplay.Tests.dll -noappdomain -parallel none \
+mono "$runner" MemBiter/tests/bin/Debug/net48/MemBiter.Tests.dll -noappdomain -parallel none | tee -a "$log" || status=1
+for class in $(grep -l "<Fact" IVMBReplay/tests/*.vb | xargs sed -n 's/^Public Class \([A-Za-z0-9_]*\).*/\1/p'); do
+    mono "$runner" IVMBReplay/tests/bin/Debug/net48/IVMBReplay.Tests.dll -noappdomain -parallel none \
         -class "IVMB_Replay.Tests.$class" | tee -a "$log" || status=1
 done
 awk '/Total: /{gsub(",","");for(i=1;i<=NF;i++){if($i=="Total:")t+=$(i+1);if($i=="Errors:")e+=$(i+1);if($i=="Failed:")f+=$(i+1)}}
